@@ -1,0 +1,56 @@
+Partial Class Form_Main
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents GroupBox_SelectFirmware As System.Windows.Forms.GroupBox
+    Friend WithEvents Btn_SelectFirmware As System.Windows.Forms.Button
+    Friend WithEvents TBox_Firmware As System.Windows.Forms.TextBox
+    Friend WithEvents Label_Firmware As System.Windows.Forms.Label
+    Friend WithEvents GroupBox_ExecuteInstall As System.Windows.Forms.GroupBox
+    Friend WithEvents TBox_Version1 As System.Windows.Forms.TextBox
+    Friend WithEvents TBox_Model As System.Windows.Forms.TextBox
+    Friend WithEvents Label_Version1 As System.Windows.Forms.Label
+    Friend WithEvents Label_VfdModel As System.Windows.Forms.Label
+    Friend WithEvents GroupBox_SelectTargetVFD As System.Windows.Forms.GroupBox
+    Friend WithEvents Button_ExecuteUpdate As System.Windows.Forms.Button
+    Friend WithEvents TBox_Version2 As System.Windows.Forms.TextBox
+    Friend WithEvents Label_Version2 As System.Windows.Forms.Label
+    Friend WithEvents Btn_InstallLog As System.Windows.Forms.Button
+    Friend WithEvents TBox_InstallLog As System.Windows.Forms.TextBox
+    Friend WithEvents CheckBox_UpdateLogFile As System.Windows.Forms.CheckBox
+    Friend WithEvents TBox_Version4 As System.Windows.Forms.TextBox
+    Friend WithEvents TBox_Version3 As System.Windows.Forms.TextBox
+    Friend WithEvents Label_Version4 As System.Windows.Forms.Label
+    Friend WithEvents Label_Version3 As System.Windows.Forms.Label
+    Friend WithEvents MenuItem_File As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuItem_File_Open As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuItem_File_Exit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuItem_View As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuItem_View_Language As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuItem_Help As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuItem_Help_About As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Timer_DelayUsb As System.Windows.Forms.Timer
+    Friend WithEvents CheckBox_ClearAlarmHistory As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox_ClearParameter As System.Windows.Forms.CheckBox
+    Friend WithEvents Button_NetworkScan As System.Windows.Forms.Button
+    Friend WithEvents MenuItem_Interface As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuItem_Interface_EtherAdapter As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuItem_Interface_USB As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuItem_Interface_Ether As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents GroupBox_SelectInterface As System.Windows.Forms.GroupBox
+    Friend WithEvents RBtn_Ethernet As RadioButton
+    Friend WithEvents RBtn_USB As RadioButton
+    Friend WithEvents PBox_USB As PictureBox
+    Friend WithEvents PBox_Ethernet As PictureBox
+    Friend WithEvents Button_EtherAdapter As Button
+    Friend WithEvents TBox_AdapterName As TextBox
+    Friend WithEvents MenuItem_Interface_ScanNetwork As ToolStripMenuItem
+    Friend WithEvents Button_ReadVfdFile As Button
+    Friend WithEvents PBar_File As ProgressBar
+    Friend WithEvents MenuStrip1 As MenuStrip
+    Friend WithEvents ToolStripSeparator4 As ToolStripSeparator
+    Friend WithEvents TBox_IP_Addr4 As TextBox
+    Friend WithEvents Label_dot3 As Label
+    Friend WithEvents TBox_IP_Addr3 As TextBox
+    Friend WithEvents Label_dot2 As Label
+End Class
