@@ -163,6 +163,12 @@ Public Class Class_Communication
         ID_D800 = &H10D8
     End Enum
 
+    '--- Index of SerialNo ---
+    Public Enum CommandIndex_e As Byte
+        MODEL_COMM_NO_DIFFERENT = 0     'Expected serial (GetSerialNumber(0))
+        MODEL_COMM_SERIAL = 1           'Present serial (GetSerialNumber(1), BootReadSerialInfo)
+    End Enum
+
 
     ''' --------------------------------------------------------------------
     ''' Enumeration Field

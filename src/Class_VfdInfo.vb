@@ -392,7 +392,7 @@ Public Class Class_VfdInfo
     End Property
     Public ReadOnly Property SerialNumber As String
         Get
-            Return _cVfdComm.SerialNumber
+            Return _cVfdComm(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL)
         End Get
     End Property
 

@@ -176,7 +176,7 @@ Partial Public Class Form_Main
 
         'USB/Ethernet
         Dim iInterfaceType As Class_VfdInfo.InterfaceType_e = tRegistry.GetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "InterfaceType")
-        If iInterfaceType = Class_VfdInfo.InterfaceType_e.ItUsb Then
+        If iInterfaceType = Class_VfdInfo.InterfaceType_e.USB Then
             RBtn_USB.Checked = True
         Else
             RBtn_Ethernet.Checked = True
@@ -218,9 +218,9 @@ Partial Public Class Form_Main
         Dim tRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
 
         If RBtn_USB.Checked Then
-            tRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "InterfaceType", Convert.ToUInt32(Class_VfdInfo.InterfaceType_e.ItUsb))
+            tRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "InterfaceType", Convert.ToUInt32(Class_VfdInfo.InterfaceType_e.USB))
         Else
-            tRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "InterfaceType", Convert.ToUInt32(Class_VfdInfo.InterfaceType_e.ItEthernet))
+            tRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "InterfaceType", Convert.ToUInt32(Class_VfdInfo.InterfaceType_e.Ether))
         End If
         tRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "FirmwareFilePath", TBox_Firmware.Text)
         tRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "InstallLogFilePath", TBox_InstallLog.Text)

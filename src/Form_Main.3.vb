@@ -24,8 +24,8 @@ Partial Public Class Form_Main
     Private Sub UpdateDataGridView()
         Dim lstRowIndex As Integer
         Dim lstColIndex As Object
-        Dim sFileVersion1 As String
-        Dim sFileVersion2 As String
+        Dim sFileVersion1 As UInteger
+        Dim sFileVersion2 As UInteger
         Dim i As Integer
 
         sFileVersion1 = Library.RomNo2Value(TBox_Version1.Text)

@@ -50,7 +50,7 @@ Partial Public Class Form_Main
         If File.Exists(TBox_Firmware.Text) = False Then
             'ファームウェアアップデートファイル均しい
             Using msgbox As New Class_MsgBox(Me)
-                MessageBox.Show(GetIniValue(gastLanguageData.astMainWindow, "DialogMessage_07") & "(ERR#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.CANNOTFIND_FIRMWAREFILE).ToString("X4") & ")", GetIniValue(gastLanguageData.astMainWindow, "DialogCaption_07"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(GetIniValue(gastLanguageData.astMainWindow, "DialogMessage_07") & "(ERR#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_File_Not_Found).ToString("X4") & ")", GetIniValue(gastLanguageData.astMainWindow, "DialogCaption_07"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Using
             Exit Sub
         End If
@@ -84,7 +84,7 @@ Partial Public Class Form_Main
         '無関係のコンポーネントを無効　end
 
         'ファームウェアファイルを解読
-        If geInstallerMode = ApplicationMode_e.UserMode Then
+        If geInstallerMode = ApplicationMode_e.NormalMode Then
             ' The last argument is False only in user mode.
             uiRet = tVfdCrypt.DecryptVfdFile(aucFileData, _tVfdFile, False)
         Else
@@ -177,7 +177,7 @@ Partial Public Class Form_Main
         If AdapterList.Count = 0 Then
             'Ethernetアダプター探し失敗
             Using msgbox As New Class_MsgBox(Me)
-                MessageBox.Show(GetIniValue(gastLanguageData.astMainWindow, "DialogMessage_10") & "(ERR#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.CANNOTFIND_DEVICE).ToString("X4") & ")", GetIniValue(gastLanguageData.astMainWindow, "DialogCaption_10"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(GetIniValue(gastLanguageData.astMainWindow, "DialogMessage_10") & "(ERR#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_No_Ethernet_Adapter).ToString("X4") & ")", GetIniValue(gastLanguageData.astMainWindow, "DialogCaption_10"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Using
             Exit Sub
         End If
@@ -317,7 +317,7 @@ Partial Public Class Form_Main
                     If _lstVfdInfo.Count = 0 Then
                         'ストでするデバイスが見つかりません
                         Using msgbox As New Class_MsgBox(Me)
-                            MessageBox.Show(GetIniValue(gastLanguageData.astMainWindow, "DialogMessage_11") & "(ERR#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.CANNOTFIND_VFD).ToString("X4") & ")", GetIniValue(gastLanguageData.astMainWindow, "DialogCaption_11"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                            MessageBox.Show(GetIniValue(gastLanguageData.astMainWindow, "DialogMessage_11") & "(ERR#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_VFD_Not_Found).ToString("X4") & ")", GetIniValue(gastLanguageData.astMainWindow, "DialogCaption_11"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         End Using
                     End If
                 End If
@@ -326,7 +326,7 @@ Partial Public Class Form_Main
         Else
             'Ethernetアダプター探し失敗
             Using msgbox As New Class_MsgBox(Me)
-                MessageBox.Show(GetIniValue(gastLanguageData.astMainWindow, "DialogMessage_10") & "(ERR#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.CANNOTFIND_DEVICE).ToString("X4") & ")", GetIniValue(gastLanguageData.astMainWindow, "DialogCaption_10"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(GetIniValue(gastLanguageData.astMainWindow, "DialogMessage_10") & "(ERR#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_No_Ethernet_Adapter).ToString("X4") & ")", GetIniValue(gastLanguageData.astMainWindow, "DialogCaption_10"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Using
             'アプリを復旧
         End If
@@ -477,11 +477,11 @@ Partial Public Class Form_Main
                 '"VFD通信初期化に失敗しました"
                 tVfdInfo.DeviceStatus = DeviceStatus_e.UpdateFailed
                 '"アップデートに失敗しました"
-                Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.COMM_INVALID_CONNECT).ToString("X4") & ")")
+                Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Pr_Chk0).ToString("X4") & ")")
                 Return eRet
             End If
 
-            If geInstallerMode = ApplicationMode_e.UserMode Then
+            If geInstallerMode = ApplicationMode_e.NormalMode Then
                 'FR-E800 Bootdデバイスバージョンのチェック
                 If (tVfdInfo.VfdComm.MachineCode = VfdMachineCode.ID_E800) Then
                     ' In user mode, drives whose boot version is below the minimum for their model
@@ -491,7 +491,7 @@ Partial Public Class Form_Main
                         tVfdInfo.DeviceStatus = DeviceStatus_e.UpdateFailed
 
                         '"このバージョンはサポートしていません"
-                        Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_NotSupport") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.NOT_SUPPORT_VFDVERSION).ToString("X4") & ")")
+                        Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_NotSupport") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Not_Supported_VFD).ToString("X4") & ")")
                         Return ErrorCode_e.VFD_BOOT_NOT_SUPPORT_VFD
                     End If
                 ElseIf (tVfdInfo.VfdComm.MachineCode = VfdMachineCode.ID_D800) Then
@@ -500,7 +500,7 @@ Partial Public Class Form_Main
                         tVfdInfo.DeviceStatus = DeviceStatus_e.UpdateFailed
 
                         '"このバージョンはサポートしていません"
-                        Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_NotSupport") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.NOT_SUPPORT_VFDVERSION).ToString("X4") & ")")
+                        Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_NotSupport") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Not_Supported_VFD).ToString("X4") & ")")
                         Return ErrorCode_e.VFD_BOOT_NOT_SUPPORT_VFD
                     End If
                 End If
@@ -542,7 +542,7 @@ Partial Public Class Form_Main
                     '状態終了モードに移行に失敗
                     tVfdInfo.DeviceStatus = DeviceStatus_e.UpdateFailed
                     '"アップデートに失敗しました"
-                    Call InstallProgress(iIndex, "" & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.RELEASE_LEVEL3).ToString("X4") & ")")
+                    Call InstallProgress(iIndex, "" & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Program0).ToString("X4") & ")")
 
                     Return eRet
                 End If
@@ -585,7 +585,7 @@ Partial Public Class Form_Main
                         '状態終了モードに移行に失敗
                         tVfdInfo.DeviceStatus = DeviceStatus_e.UpdateFailed
                         '"アップデートに失敗しました"
-                        Call InstallProgress(iIndex, "" & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.RELEASE_LEVEL3).ToString("X4") & ")")
+                        Call InstallProgress(iIndex, "" & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Program0).ToString("X4") & ")")
 
                         Return eRet
                     End If
@@ -667,7 +667,7 @@ Partial Public Class Form_Main
                 If eRet <> ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
 
                     tVfdInfo.DeviceStatus = DeviceStatus_e.UpdateFailed
-                    Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.BOOT_START_PROGRAM).ToString("X4") & ")")
+                    Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Program1).ToString("X4") & ")")
 
                     Return eRet
                 End If
@@ -727,7 +727,7 @@ Partial Public Class Form_Main
                     If DateAndTime.Now.Subtract(StartTime).Minutes >= 1 Then
                         'タイムアウト
                         tVfdInfo.DeviceStatus = DeviceStatus_e.UpdateFailed
-                        Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.BOOT_WAIT_PROGRAM).ToString("X4") & ")")
+                        Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Program2).ToString("X4") & ")")
 
                         Return ErrorCode_e.VFD_NOT_BOOT_STARTED
                     End If

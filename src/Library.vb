@@ -7,7 +7,7 @@ Imports WinDriver
 Imports System.Text.RegularExpressions
 Imports System.Diagnostics
 
-Module Library
+Public Module Library
 
 #Region "列挙体定義"
     ''' <summary>

@@ -1,0 +1,55 @@
+Imports VFD_Update_Tool2.Class_VfdInfo
+
+''' <summary>
+''' The start: Class_Main loads the language and the installer mode, and the main window opens.
+''' </summary>
+Public Class StartTests
+
+    Private Const REG_KEY As String = "Software\MELVIRIX\VFD Firmware Update Tool2"
+
+    <Fact>
+    Public Sub ModeFromArguments_NeedsThePassword()
+        Dim sMode As String = VFD_Update_Tool2.My.Resources.IDS_ARG_CMD_MODE
+        Dim sPassword As String = VFD_Update_Tool2.My.Resources.IDS_ARG_CMD_PASSWORD
+        Dim sWord As String = VFD_Update_Tool2.My.Resources.IDS_ARG_DATA_NAGOYA
+
+        Assert.Equal(ApplicationMode_e.AdminMode, Class_Main.GetInstallerMode({sMode, "2", sPassword, sWord}))
+        Assert.Equal(ApplicationMode_e.NormalMode, Class_Main.GetInstallerMode({sMode, "2", sPassword, sWord & "x"}))
+        Assert.Equal(ApplicationMode_e.NormalMode, Class_Main.GetInstallerMode({sMode, "1"}))
+        Assert.Equal(ApplicationMode_e.NormalMode, Class_Main.GetInstallerMode({}))
+    End Sub
+
+    <Fact>
+    Public Sub LanguageFromRegistry_EnglishWhenNoneIsSet()
+        Dim cRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
+        Dim sFolder As String = AppDomain.CurrentDomain.BaseDirectory
+        Try
+            cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", "")
+            Class_Main.LoadLanguage(sFolder)
+            Assert.Equal("en", GetIniValue(Class_Main.gastLanguageData.astLanguage, "Code"))
+
+            cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", "Japanese.ini")
+            Class_Main.LoadLanguage(sFolder)
+            Assert.Equal("ja", GetIniValue(Class_Main.gastLanguageData.astLanguage, "Code"))
+        Finally
+            cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", "")
+            Class_Main.LoadLanguage(sFolder)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MainWindow_OpensInEnglishInUsbMode()
+        Dim cRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
+        cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", "")
+        cRegistry.SetRegistryData(REG_KEY, "InterfaceType", 0UI)
+        Class_Main.LoadLanguage(AppDomain.CurrentDomain.BaseDirectory)
+
+        Using oForm As New Form_Main
+            Assert.Equal("Open VFD file", oForm.MenuItem_File_Open.Text)
+            Assert.Equal("Read File", oForm.Button_ReadVfdFile.Text)
+            Assert.True(oForm.RBtn_USB.Checked)
+            Assert.True(oForm.MenuItem_Interface_USB.Checked)
+        End Using
+    End Sub
+
+End Class
