@@ -5,7 +5,7 @@ Imports VFD_Update_Tool2.Class_VfdInfo
 ''' </summary>
 Public Class StartTests
 
-    Private Const REG_KEY As String = "Software\MELVIRIX\VFD Firmware Update Tool2"
+
 
     <Fact>
     Public Sub ModeFromArguments_NeedsThePassword()
