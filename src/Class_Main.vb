@@ -24,7 +24,7 @@ Public Module Class_Main
         geInstallerMode = GetInstallerMode(args)
         gastVfdModelName = LoadVfdModelName(Path.Combine(sAppFolder, MODEL_NAME_FILE))
 
-        Application.Run(New Form_Main)
+        Application.Run(My.Forms.Form_Main)
     End Sub
 
     ''' <summary>

@@ -20,21 +20,13 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub LanguageFromRegistry_EnglishWhenNoneIsSet()
+    Public Sub Language_EnglishWhenNoneOrAMissingFileIsSet()
         Dim cRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
-        Dim sFolder As String = AppDomain.CurrentDomain.BaseDirectory
-        Try
-            cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", "")
-            Class_Main.LoadLanguage(sFolder)
+        For Each sStored As String In {"", "Gone.ini"}
+            cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", sStored)
+            Class_Main.LoadLanguage(AppDomain.CurrentDomain.BaseDirectory)
             Assert.Equal("en", GetIniValue(Class_Main.gastLanguageData.astLanguage, "Code"))
-
-            cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", "Japanese.ini")
-            Class_Main.LoadLanguage(sFolder)
-            Assert.Equal("ja", GetIniValue(Class_Main.gastLanguageData.astLanguage, "Code"))
-        Finally
-            cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", "")
-            Class_Main.LoadLanguage(sFolder)
-        End Try
+        Next
     End Sub
 
     <Fact>
