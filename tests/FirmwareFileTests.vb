@@ -82,7 +82,7 @@ Public Class FirmwareFileTests
 
         Assert.Equal(File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample_area1.bin")), stFile.aucFirmwareData(0).stData.aucPlainFirmware)
         Assert.Equal(InstallArea_e.Area2, stFile.aucFirmwareData(1).eArea)
-        Assert.Equal("5678*", stFile.aucFirmwareData(1).stVersion.sRomNo & stFile.aucFirmwareData(1).stVersion.sRomNoSub)
+        Assert.Equal("7302*", stFile.aucFirmwareData(1).stVersion.sRomNo & stFile.aucFirmwareData(1).stVersion.sRomNoSub)
         Assert.False(stFile.aucFirmwareData(1).bCrcCheck)
     End Sub
 

@@ -13,6 +13,7 @@ Public Module MainWindowHelper
         cRegistry.SetRegistryData(REG_KEY, "SplashScreen", 0UI)
         Class_Main.LoadLanguage(AppDomain.CurrentDomain.BaseDirectory)
         Class_Main.geInstallerMode = eMode
+        Class_Main.gastVfdModelName = Class_Main.LoadVfdModelName(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Class_Main.MODEL_NAME_FILE))
         Return VFD_Update_Tool2.My.MyProject.Forms.Form_Main
     End Function
 

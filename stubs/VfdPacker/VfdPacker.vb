@@ -133,9 +133,10 @@ Public Module VfdPacker
         oBody.Write(aucCrypt, 0, aucCrypt.Length)
     End Sub
 
-    Private Delegate Sub CreateKey_d(ByVal pIV As IntPtr, ByVal pKey As IntPtr)
+    Public Delegate Sub CreateKey_d(ByVal pIV As IntPtr, ByVal pKey As IntPtr)
 
-    Private Function Encrypt(ByVal aucPlain As Byte(), ByVal aucIv As Byte(), ByVal fnCreateKey As CreateKey_d) As Byte()
+    ''' <summary>The stand-in key of an IV, from CreateKey or CreateKey2.</summary>
+    Public Function StandInKey(ByVal aucIv As Byte(), ByVal fnCreateKey As CreateKey_d) As Byte()
         Dim pIv As IntPtr = Marshal.AllocCoTaskMem(16)
         Dim pKey As IntPtr = Marshal.AllocCoTaskMem(16)
         Dim aucKey(15) As Byte
@@ -144,8 +145,12 @@ Public Module VfdPacker
         Marshal.Copy(pKey, aucKey, 0, 16)
         Marshal.FreeCoTaskMem(pIv)
         Marshal.FreeCoTaskMem(pKey)
+        Return aucKey
+    End Function
+
+    Private Function Encrypt(ByVal aucPlain As Byte(), ByVal aucIv As Byte(), ByVal fnCreateKey As CreateKey_d) As Byte()
         Using oAes As New AesManaged With {.Mode = CipherMode.CBC, .Padding = PaddingMode.PKCS7}
-            Using oTransform As ICryptoTransform = oAes.CreateEncryptor(aucKey, aucIv)
+            Using oTransform As ICryptoTransform = oAes.CreateEncryptor(StandInKey(aucIv, fnCreateKey), aucIv)
                 Return oTransform.TransformFinalBlock(aucPlain, 0, aucPlain.Length)
             End Using
         End Using

@@ -86,6 +86,12 @@ Namespace WD_API
                 Catch ex As Exception When Not _bDisposed
                     ' The stand-in is not up yet: try again shortly.
                 End Try
+                ' The bus is gone with the connection: so are its devices.
+                For Each pDev As Class_UsbDevice In _dictDevices.Values.ToList()
+                    pDev.Close()
+                    If Not _bDisposed AndAlso _fnDetach IsNot Nothing Then _fnDetach(pDev)
+                Next
+                _dictDevices.Clear()
                 If Not _bDisposed Then Thread.Sleep(500)
             Loop
         End Sub
