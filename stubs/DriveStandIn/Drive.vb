@@ -39,7 +39,7 @@ Public Class Drive
 
     Private _dtRestartEnd As Date = Date.MinValue
     Private _dtDetachAt As Date = Date.MinValue
-    Private _bRestartIntoBoot As Boolean
+    Private _bRestartIntoBoot As Boolean, _bRestartDetaches As Boolean
     Private _bBootCodeLoaded As Boolean
     Private _usCmdArea As UShort, _usCommand As UShort, _usRunState As UShort
     Private _aucCryptIv As Byte(), _oCrypt As IO.MemoryStream, _ulCryptAddr As UInteger
@@ -115,17 +115,22 @@ Public Class Drive
             _dtRestartEnd = Date.MinValue
             _InBootMode = _bRestartIntoBoot
             Log("restarted in " & If(_InBootMode, "boot", "VFD") & " mode")
-            If _Plugged Then RaiseEvent Attached(Me)
+            If _Plugged AndAlso _bRestartDetaches Then RaiseEvent Attached(Me)
         End If
     End Sub
 
-    Private Sub Restart(ByVal bIntoBoot As Boolean, ByVal iMilliseconds As Integer)
+    ''' <summary>
+    ''' A restart goes off the bus and comes back (bDetach), or, for a short one after a clear, only
+    ''' stops answering for a moment.
+    ''' </summary>
+    Private Sub Restart(ByVal bIntoBoot As Boolean, ByVal iMilliseconds As Integer, Optional ByVal bDetach As Boolean = True)
         _bRestartIntoBoot = bIntoBoot
+        _bRestartDetaches = bDetach
         _bBootCodeLoaded = False
         _dtRestartEnd = Now.AddMilliseconds(iMilliseconds)
         Log("restarting into " & If(bIntoBoot, "boot", "VFD") & " mode")
         ' Goes away just after its reply has gone out.
-        _dtDetachAt = Now.AddMilliseconds(50)
+        If bDetach Then _dtDetachAt = Now.AddMilliseconds(50)
     End Sub
 
     Private Sub Log(ByVal sText As String)
@@ -211,8 +216,11 @@ Public Class Drive
             Case "8F11"
                 Restart(True, RESTART_MS)
                 Return VfdStx(st, New String("0"c, 18))
-            Case "84E1", "84F1", "84F9", "8628"
+            Case "84E1"
                 Restart(False, RESTART_MS)
+                Return VfdAck(st)
+            Case "84F1", "84F9", "8628"
+                Restart(False, RESTART_MS, False)
                 Return VfdAck(st)
         End Select
 
