@@ -23,6 +23,7 @@ Public Class StandIn
     Private ReadOnly _dictPipes As New Dictionary(Of Drive, List(Of TcpClient))
     Private ReadOnly _dictAttachId As New Dictionary(Of Drive, String)
     Private ReadOnly _lstUdp As New List(Of UdpClient)
+    Private ReadOnly _dictUdp As New Dictionary(Of Drive, UdpClient)
     Private _oListener As TcpListener
     Private _iAttachCount As Integer
     Private _bStopped As Boolean
@@ -78,9 +79,17 @@ Public Class StandIn
             oUdp.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
             oUdp.Client.Bind(New IPEndPoint(IPAddress.Parse(oDrive.IpAddr), ETHERNET_PORT))
             _lstUdp.Add(oUdp)
+            _dictUdp(oDrive) = oUdp
             Dim oTarget As Drive = oDrive
             RunThread(Sub() ServeEthernet(oUdp, oTarget))
         Next
+        If _dictUdp.Count > 0 Then
+            Dim oBroadcast As New UdpClient()
+            oBroadcast.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
+            oBroadcast.Client.Bind(New IPEndPoint(IPAddress.Any, ETHERNET_PORT))
+            _lstUdp.Add(oBroadcast)
+            RunThread(Sub() ServeBroadcast(oBroadcast))
+        End If
 
         RunThread(Sub()
                       Do Until _bStopped
@@ -232,6 +241,10 @@ Public Class StandIn
         Do Until _bStopped
             Dim oRemote As New IPEndPoint(IPAddress.Any, 0)
             Dim aucRequest As Byte() = oUdp.Receive(oRemote)
+            If aucRequest.Length = 39 AndAlso aucRequest(0) = Form_SearchProgress.SEARCH_REQUEST Then
+                AnswerSearch(oDrive, aucRequest, oRemote)
+                Continue Do
+            End If
             If aucRequest.Length <= 39 Then Continue Do
             Dim aucFrame(aucRequest.Length - 39 + 3) As Byte
             Array.Copy(aucRequest, 39, aucFrame, 4, aucRequest.Length - 39)
@@ -244,6 +257,31 @@ Public Class StandIn
             Array.Copy(aucReply, 4, aucPacket, 41, aucReply.Length - 4)
             oUdp.Send(aucPacket, aucPacket.Length, oRemote)
         Loop
+    End Sub
+
+    ''' <summary>A broadcast search reaches every Ethernet drive; each answers from its own address.</summary>
+    Private Sub ServeBroadcast(ByVal oUdp As UdpClient)
+        Do Until _bStopped
+            Dim oRemote As New IPEndPoint(IPAddress.Any, 0)
+            Dim aucRequest As Byte() = oUdp.Receive(oRemote)
+            If aucRequest.Length <> 39 OrElse aucRequest(0) <> Form_SearchProgress.SEARCH_REQUEST Then Continue Do
+            For Each oDrive As Drive In Drives.Where(Function(d) Not d.IsUsb)
+                AnswerSearch(oDrive, aucRequest, oRemote)
+            Next
+        Loop
+    End Sub
+
+    ''' <summary>The search answer of Form_SearchProgress: host, MAC, IP, mask, gateway, model code.</summary>
+    Private Sub AnswerSearch(ByVal oDrive As Drive, ByVal aucRequest As Byte(), ByVal oRemote As IPEndPoint)
+        If Not oDrive.Plugged OrElse oDrive.Restarting Then Return
+        Dim aucInfo As Byte() = Text.Encoding.ASCII.GetBytes(String.Join(",", oDrive.HostName, oDrive.MacAddr, oDrive.IpAddr, oDrive.SubnetMask, oDrive.DefaultGateway, oDrive.MachineCode.ToString("X4")))
+        Dim aucPacket(41 + aucInfo.Length - 1) As Byte
+        aucPacket(0) = Form_SearchProgress.SEARCH_ANSWER
+        aucPacket(37) = aucRequest(35)
+        aucPacket(38) = aucRequest(36)
+        Array.Copy(aucInfo, 0, aucPacket, 41, aucInfo.Length)
+        Console.WriteLine("[" & oDrive.Name & "] search -> answered")
+        _dictUdp(oDrive).Send(aucPacket, aucPacket.Length, oRemote)
     End Sub
 #End Region
 
