@@ -59,7 +59,7 @@ Public Class EthernetTests
     <Fact>
     Public Sub BroadcastScan_ListsTheDrives_DuplicatesAndOtherNetworksCannotBeChecked()
         Using oStandIn As DriveStandIn.StandIn = NewStandIn("eth1", "eth2", DUPLICATE, OTHER_NETWORK), oForm As Form_Main = NewEthernetWindow()
-            Scan(oForm)
+            Scan(oForm, Sub(oDialog) CType(Box(oDialog, "RadioButton_Broardcast"), RadioButton).Checked = True)
 
             Dim lstRows As List(Of DataGridViewRow) = oForm.DataGridView_VFD.Rows.Cast(Of DataGridViewRow)().ToList()
             Assert.Equal({"198.51.100.21", "198.51.100.22", "198.51.100.22", "203.0.113.5"}, lstRows.Select(Function(r) CStr(r.Cells(4).Value)).OrderBy(Function(s) s).ToArray())
@@ -76,12 +76,12 @@ Public Class EthernetTests
     <Fact>
     Public Sub UnicastScan_ListsTheRangeAndKeepsItsSettings()
         Using oStandIn As DriveStandIn.StandIn = NewStandIn("eth1", "eth2")
-            Dim oForm As Form_Main = NewEthernetWindow()
-            Scan(oForm, Sub(oDialog) SetUnicast(oDialog, "198.51.100.20", "198.51.100.22", "24"))
-            Assert.Equal(2, oForm.DataGridView_VFD.RowCount)
-
-            Using New MessageBoxAnswer(DialogResult.Yes)
-                oForm.Close()
+            Using oForm As Form_Main = NewEthernetWindow()
+                Scan(oForm, Sub(oDialog) SetUnicast(oDialog, "198.51.100.20", "198.51.100.22", "24"))
+                Assert.Equal(2, oForm.DataGridView_VFD.RowCount)
+                Using New MessageBoxAnswer(DialogResult.Yes)
+                    oForm.Close()
+                End Using
             End Using
             Dim cRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
             Assert.Equal(1, cRegistry.GetRegistryData(REG_KEY, "EthernetSearchType"))

@@ -11,6 +11,7 @@ Public Module MainWindowHelper
     Public Function NewMainWindow(Optional ByVal eMode As Class_VfdInfo.ApplicationMode_e = Class_VfdInfo.ApplicationMode_e.NormalMode) As Form_Main
         Dim cRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
         cRegistry.SetRegistryData(REG_KEY, "SplashScreen", 0UI)
+        cRegistry.SetRegistryData(REG_KEY, "InterfaceType", 0UI)
         Class_Main.LoadLanguage(AppDomain.CurrentDomain.BaseDirectory)
         Class_Main.geInstallerMode = eMode
         Class_Main.gastVfdModelName = Class_Main.LoadVfdModelName(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Class_Main.MODEL_NAME_FILE))

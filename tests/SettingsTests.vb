@@ -84,7 +84,8 @@ Public Class SettingsTests
             Assert.Equal({"Exit the Firmware Update Tool?"}, oAnswer.Messages)
         End Using
 
-        Using oNext As Form_Main = NewMainWindow()
+        Assert.True(oForm.IsDisposed)
+        Using oNext As Form_Main = VFD_Update_Tool2.My.MyProject.Forms.Form_Main
             Assert.Equal(sFirmware, oNext.TBox_Firmware.Text)
             Assert.Equal(sLog, oNext.TBox_InstallLog.Text)
             Assert.True(oNext.CheckBox_ClearParameter.Checked)
@@ -97,7 +98,6 @@ Public Class SettingsTests
         Using oNext As Form_Main = NewMainWindow()
             Assert.Equal("", oNext.TBox_Firmware.Text)
         End Using
-        Call New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser).SetRegistryData(REG_KEY, "InterfaceType", 0UI)
     End Sub
 
 End Class

@@ -240,7 +240,8 @@ Public Class StandIn
     Private Sub ServeEthernet(ByVal oUdp As UdpClient, ByVal oDrive As Drive)
         Do Until _bStopped
             Dim oRemote As New IPEndPoint(IPAddress.Any, 0)
-            Dim aucRequest As Byte() = oUdp.Receive(oRemote)
+            Dim aucRequest As Byte() = ReceiveUdp(oUdp, oRemote)
+            If aucRequest Is Nothing Then Continue Do
             If aucRequest.Length = 39 AndAlso aucRequest(0) = Form_SearchProgress.SEARCH_REQUEST Then
                 AnswerSearch(oDrive, aucRequest, oRemote)
                 Continue Do
@@ -259,12 +260,24 @@ Public Class StandIn
         Loop
     End Sub
 
+    ''' <summary>
+    ''' The next datagram, or Nothing after an error that a peer's ICMP answer leaves on the socket
+    ''' (a program that already closed its port), which is not the drive's concern.
+    ''' </summary>
+    Private Function ReceiveUdp(ByVal oUdp As UdpClient, ByRef oRemote As IPEndPoint) As Byte()
+        Try
+            Return oUdp.Receive(oRemote)
+        Catch ex As SocketException When Not _bStopped
+            Return Nothing
+        End Try
+    End Function
+
     ''' <summary>A broadcast search reaches every Ethernet drive; each answers from its own address.</summary>
     Private Sub ServeBroadcast(ByVal oUdp As UdpClient)
         Do Until _bStopped
             Dim oRemote As New IPEndPoint(IPAddress.Any, 0)
-            Dim aucRequest As Byte() = oUdp.Receive(oRemote)
-            If aucRequest.Length <> 39 OrElse aucRequest(0) <> Form_SearchProgress.SEARCH_REQUEST Then Continue Do
+            Dim aucRequest As Byte() = ReceiveUdp(oUdp, oRemote)
+            If aucRequest Is Nothing OrElse aucRequest.Length <> 39 OrElse aucRequest(0) <> Form_SearchProgress.SEARCH_REQUEST Then Continue Do
             For Each oDrive As Drive In Drives.Where(Function(d) Not d.IsUsb)
                 AnswerSearch(oDrive, aucRequest, oRemote)
             Next
