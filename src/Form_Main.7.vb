@@ -10,6 +10,7 @@ Partial Public Class Form_Main
     ''' </summary>
     Private Async Sub Btn_Install_Click(sender As Object, e As EventArgs) Handles Button_ExecuteUpdate.Click
         Dim eResult1 As Class_Communication.ErrorCode_e()
+        Dim eResult2 As Class_Communication.ErrorCode_e()
         Dim eResult3 As Class_Communication.ErrorCode_e()
         Dim eResult4 As Class_Communication.ErrorCode_e()
         Dim eResult5 As Class_Communication.ErrorCode_e()
@@ -140,19 +141,17 @@ Partial Public Class Form_Main
             Dim iIndex As Integer = i - 1
             lstTask2.Add(Task.Run(Function() InstallSequence_Step2(iIndex, eResult1)))
         Next
-        Await Task.WhenAll(lstTask2)
+        eResult2 = Await Task.WhenAll(lstTask2)
 
         For i As Integer = 1 To _lstVfdInfo.Count
             Dim iIndex As Integer = i - 1
-            ' Step 3 gets the results of step 1, because the results of step 2 are not kept.
-            lstTask3.Add(Task.Run(Function() InstallSequence_Step3(iIndex, eResult1)))
+            lstTask3.Add(Task.Run(Function() InstallSequence_Step3(iIndex, eResult2)))
         Next
         eResult3 = Await Task.WhenAll(lstTask3)
 
         For i As Integer = 1 To _lstVfdInfo.Count
             Dim iIndex As Integer = i - 1
-            ' From here on, each step gets the result array of the step before it, indexed by
-            ' drive.
+            ' Each step gets the result array of the step before it, indexed by drive.
             lstTask4.Add(Task.Run(Function() InstallSequence_Step4(iIndex, eResult3)))
         Next
         eResult4 = Await Task.WhenAll(lstTask4)

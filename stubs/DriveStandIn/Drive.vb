@@ -4,6 +4,12 @@
 ' VFD mode (ENQ/STX/ACK/NAK ASCII frames) and boot mode (SOH binary frames), each behind the 4-byte
 ' ND header. It keeps what was written (flash per area, EEPROM, parameters), restarts when told to,
 ' and does not answer while it restarts.
+' Settings, in section [DRIVE]: Name, Interface (USB or Ethernet), Location (USB), VfdCode, CodeExt,
+' CodeSub, Class, Voltage, AddCode1, AddCode2 (the codes of "0501 00"), Serial, SerialExpected,
+' Area1 to Area4 (RomNo, minor, version x 100), Boot (three boot versions), Power (1 to 4),
+' Station, Mode (VFD or Boot at the start), Fail (a VFD-mode command such as 8FA5, or a boot
+' sub-command such as 0x90, that the drive refuses), and for Ethernet IpAddr, MacAddr, SubnetMask,
+' DefaultGateway, HostName.
 Imports System.Security.Cryptography
 Imports System.Text
 
@@ -26,6 +32,7 @@ Public Class Drive
     Private ReadOnly _aiBoot(2) As Integer
     Private ReadOnly _ucPower As Byte, _ucStation As Byte
     Private ReadOnly _ucFailSubCommand As Integer      ' a boot sub-command this drive refuses (-1: none)
+    Private ReadOnly _sFailCommand As String           ' or a VFD-mode command it refuses
 
     Public ReadOnly Property InBootMode As Boolean
     Public ReadOnly Property Plugged As Boolean = True
@@ -71,7 +78,8 @@ Public Class Drive
         Next
         _ucPower = CByte(Math.Max(1UI, fnNum("Power")))
         _ucStation = CByte(fnNum("Station"))
-        _ucFailSubCommand = If(fnGet("Fail").Length > 0, CInt(fnNum("Fail")), -1)
+        _ucFailSubCommand = If(fnGet("Fail").StartsWith("0x"), CInt(fnNum("Fail")), -1)
+        _sFailCommand = fnGet("Fail")
         _InBootMode = fnGet("Mode") = "Boot"
     End Sub
 
@@ -173,6 +181,7 @@ Public Class Drive
     End Function
 
     Private Function VfdCommand(ByVal st As String, ByVal sCmd As String, ByVal sData As String) As Byte()
+        If sCmd = _sFailCommand Then Return VfdNak(st, &HA)
         Select Case sCmd
             Case "0500"
                 Return VfdStx(st, VfdCode.ToString("X8"))
@@ -190,12 +199,8 @@ Public Class Drive
                 Return VfdStx(st, "000000000000" & (_ucPower - 1).ToString("X1") & "000")
             Case "0F50"
                 Dim sSerial As String = If(sData = "00", SerialExpected, Serial)
-                If sSerial.Length = 0 Then
-                    Dim aucNone As Byte() = VfdStx(st, New String("0"c, 16))
-                    aucNone(7) = &HFF
-                    Return aucNone
-                End If
-                Return VfdStx(st, sSerial.PadRight(16).Substring(0, 16))
+                ' No serial: the field starts with FF.
+                Return VfdStx(st, If(sSerial.Length = 0, ChrW(&HFF) & New String("0"c, 15), sSerial.PadRight(16).Substring(0, 16)))
             Case "0F52"
                 Return VfdStx(st, "00000000" & "01" & "00" & New String("0"c, 28))
             Case "04FE"
@@ -242,7 +247,7 @@ Public Class Drive
     End Function
 
     Private Function VfdStx(ByVal st As String, ByVal sData As String) As Byte()
-        Dim aucBody As Byte() = Encoding.ASCII.GetBytes(" " & st & sData & " ")
+        Dim aucBody As Byte() = Encoding.GetEncoding(28591).GetBytes(" " & st & sData & " ")
         aucBody(0) = STX
         aucBody(aucBody.Length - 1) = ETX
         Dim iSum As Integer = CreateCheckSum(aucBody, 1, aucBody.Length - 2)
