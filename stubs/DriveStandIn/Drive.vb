@@ -204,7 +204,7 @@ Public Class Drive
             Case "0F52"
                 Return VfdStx(st, "00000000" & "01" & "00" & New String("0"c, 28))
             Case "04FE"
-                Return VfdStx(st, HostOrName().PadRight(20).Substring(0, 20))
+                Return VfdStx(st, If(HostName.Length > 0, HostName, Name).PadRight(20).Substring(0, 20))
             Case "0FD0"
                 Return VfdStx(st, "00000000")
             Case "8F5A", "8FA5", "8511", "8514", "9800"
@@ -240,10 +240,6 @@ Public Class Drive
             Return VfdStx(st, "0000" & ulValue.ToString("X6"))
         End If
         Return VfdNak(st, &HB)
-    End Function
-
-    Private Function HostOrName() As String
-        Return If(HostName.Length > 0, HostName, Name)
     End Function
 
     Private Function VfdStx(ByVal st As String, ByVal sData As String) As Byte()
@@ -290,17 +286,17 @@ Public Class Drive
         Select Case ucSub
             Case &H0
                 Dim r(515) As Byte
-                Put16(r, 4, MachineCode) : Put16(r, 6, CUShort(_aiBoot(0)))
+                SetData16(r, 4, MachineCode) : SetData16(r, 6, CUShort(_aiBoot(0)))
                 For i As Integer = 0 To 3
-                    Put16(r, 8 + 8 * i, CUShort(_aiArea(i)(0))) : Put16(r, 10 + 8 * i, CUShort(_aiArea(i)(1))) : Put16(r, 12 + 8 * i, CUShort(_aiArea(i)(2)))
+                    SetData16(r, 8 + 8 * i, CUShort(_aiArea(i)(0))) : SetData16(r, 10 + 8 * i, CUShort(_aiArea(i)(1))) : SetData16(r, 12 + 8 * i, CUShort(_aiArea(i)(2)))
                 Next
-                Put16(r, 14, CUShort(_aiBoot(1))) : Put16(r, 22, CUShort(_aiBoot(2)))
+                SetData16(r, 14, CUShort(_aiBoot(1))) : SetData16(r, 22, CUShort(_aiBoot(2)))
                 Log("boot 00 read model info")
                 Return BootReply(ucSub, BOOT_ACK, r)
             Case &H1
                 Dim r(12) As Byte
-                Put16(r, 0, CUShort(VfdCode >> 16)) : Put16(r, 2, CUShort(VfdCode And &HFFFFUI))
-                Put16(r, 4, _usCodeExt) : Put16(r, 6, _usClass)
+                SetData16(r, 0, CUShort(VfdCode >> 16)) : SetData16(r, 2, CUShort(VfdCode And &HFFFFUI))
+                SetData16(r, 4, _usCodeExt) : SetData16(r, 6, _usClass)
                 r(8) = _ucCodeSub : r(9) = _ucVoltage : r(10) = _ucAddCode1 : r(11) = _ucAddCode2 : r(12) = _ucPower
                 Log("boot 01 read basic info")
                 Return BootReply(ucSub, BOOT_ACK, r)
@@ -311,12 +307,12 @@ Public Class Drive
                 Return BootReply(ucSub, BOOT_ACK, r)
             Case &H3
                 Dim r(9) As Byte
-                Put16(r, 2, _usCommand) : Put16(r, 4, _usCmdArea) : Put16(r, 6, _usCommand) : Put16(r, 8, _usRunState)
+                SetData16(r, 2, _usCommand) : SetData16(r, 4, _usCmdArea) : SetData16(r, 6, _usCommand) : SetData16(r, 8, _usRunState)
                 Log("boot 03 status: run state " & _usRunState)
                 _usRunState = CUShort(Math.Max(0, _usRunState - 6))
                 Return BootReply(ucSub, BOOT_ACK, r)
             Case &H7F
-                Dim ulAddr As UInteger = Get32(d, 2)
+                Dim ulAddr As UInteger = GetData32(d, 2)
                 Dim r(d(6) * 256 + d(7) - 1) As Byte
                 Dim oArea As SortedDictionary(Of UInteger, Byte) = AreaOf(_usCmdArea)
                 For i As Integer = 0 To r.Length - 1
@@ -334,7 +330,7 @@ Public Class Drive
                 Return BootOk(ucSub)
             Case &H8F
                 _bBootCodeLoaded = True
-                Log(String.Format("boot 8F boot code {0} bytes at {1:X8}", d.Length - 6, Get32(d, 2)))
+                Log(String.Format("boot 8F boot code {0} bytes at {1:X8}", d.Length - 6, GetData32(d, 2)))
                 Return BootOk(ucSub)
             Case &HFD
                 Dim iDelay As Integer = If(d(0) = &HD0, d(1) * 1000, RESTART_MS)
@@ -368,7 +364,7 @@ Public Class Drive
                 Log("boot 90 erase area " & _usCmdArea)
                 Return BootOk(ucSub)
             Case &H91, &H94
-                Dim ulAddr As UInteger = Get32(d, 6)
+                Dim ulAddr As UInteger = GetData32(d, 6)
                 Dim aucData(d.Length - 13) As Byte
                 Array.Copy(d, 10, aucData, 0, aucData.Length)
                 If ucSub = &H91 Then
@@ -399,7 +395,7 @@ Public Class Drive
             Log("boot 95 without boot code -> refused")
             Return BootError(ucSub, &H4005)
         End If
-        Dim ulAddr As UInteger = Get32(d, 6), ulIndex As UInteger = Get32(d, 10)
+        Dim ulAddr As UInteger = GetData32(d, 6), ulIndex As UInteger = GetData32(d, 10)
         Dim iLength As Integer = d(d.Length - 2) * 256 + d(d.Length - 1)
         Dim iStart As Integer = 14
         If ulIndex = 0 Then
@@ -483,15 +479,6 @@ Public Class Drive
 
     Private Shared Function WithHeader(ByVal ucType As Byte, ByVal aucBody As Byte()) As Byte()
         Return {ucType, CByte(0), CByte(aucBody.Length And &HFF), CByte(aucBody.Length >> 8)}.Concat(aucBody).ToArray()
-    End Function
-
-    Private Shared Sub Put16(ByVal aucData As Byte(), ByVal iIndex As Integer, ByVal usValue As UShort)
-        aucData(iIndex) = CByte(usValue >> 8)
-        aucData(iIndex + 1) = CByte(usValue And &HFFUS)
-    End Sub
-
-    Private Shared Function Get32(ByVal aucData As Byte(), ByVal iIndex As Integer) As UInteger
-        Return GetData32(aucData, iIndex)
     End Function
 
 End Class
