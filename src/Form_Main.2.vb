@@ -26,6 +26,8 @@ Partial Public Class Form_Main
     ''' <remarks>USB経由でアクセスするデバイスを接続可能にします. RadioButton, MenuUtemでdouble main switchを実装するためのイベントです.</remarks>
     Private Sub Interface_USB_Click(sender As System.Object, _
                                     e As System.EventArgs) Handles MenuItem_Interface_USB.Click, RBtn_USB.Click, PBox_USB.Click
+        ' Mono's RadioButton flips Checked on a click even with AutoCheck off; Windows' does not.
+        If sender Is RBtn_USB AndAlso RBtn_USB.Checked = RBtn_Ethernet.Checked Then RBtn_USB.Checked = Not RBtn_USB.Checked
         If ((RBtn_USB.Checked = True) Or _
             (_eInstallFlag <> InstallStatus_e.Wait) Or _
             (_bUsbBusy = True)) Then
@@ -119,6 +121,8 @@ Partial Public Class Form_Main
     ''' <remarks>Ethernet経由でアクセスするデバイスを接続可能にします. RadioButton, MenuUtemでdouble main switchを実装するためのイベントです.</remarks>
     Private Sub Interface_Ethernet_Click(sender As System.Object, _
                                          e As System.EventArgs) Handles MenuItem_Interface_Ether.Click, RBtn_Ethernet.Click, PBox_Ethernet.Click
+        ' Mono's RadioButton flips Checked on a click even with AutoCheck off; Windows' does not.
+        If sender Is RBtn_Ethernet AndAlso RBtn_USB.Checked = RBtn_Ethernet.Checked Then RBtn_Ethernet.Checked = Not RBtn_Ethernet.Checked
         If RBtn_Ethernet.Checked = True Or _
             _eInstallFlag <> InstallStatus_e.Wait Or _
             _bUsbBusy = True Then

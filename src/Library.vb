@@ -690,6 +690,10 @@ Public Module Library
                 oItem(0).Text = stIniData.sValue
             End If
         Next stIniData
+        ' Mono's Find does not look into drop-down items, so each drop-down is searched in turn.
+        For Each oDropDown As ToolStripDropDownItem In oMenuStrip.OfType(Of ToolStripDropDownItem)()
+            SetMenustripLanguage(oDropDown.DropDownItems, astIniData)
+        Next oDropDown
     End Sub
 
     ''' <summary>

@@ -22,6 +22,8 @@ Public Class SettingsTests
             Using oForm As Form_Main = NewMainWindow()
                 Assert.Equal("ja", GetIniValue(Class_Main.gastLanguageData.astLanguage, "Code"))
                 Assert.Equal("ファイル", oForm.MenuItem_File.Text)
+                Assert.Equal("VFDファイルを開く", oForm.MenuItem_File_Open.Text)
+                Assert.Equal("バージョン情報...", oForm.MenuItem_Help_About.Text)
             End Using
         Finally
             cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", "")

@@ -1,5 +1,5 @@
 ' STAND-IN for a variable-frequency drive (VFD), a device that can't be had here: one drive of the
-' drive stand-in, set up from a small settings file (see sample_*.ini). It answers the frames the
+' drive stand-in, set up from a small settings file (see drive_*.ini). It answers the frames the
 ' program's Class_Communication sends, laid out as that class builds requests and reads replies:
 ' VFD mode (ENQ/STX/ACK/NAK ASCII frames) and boot mode (SOH binary frames), each behind the 4-byte
 ' ND header. It keeps what was written (flash per area, EEPROM, parameters), restarts when told to,

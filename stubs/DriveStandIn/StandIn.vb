@@ -1,5 +1,5 @@
 ' STAND-IN for the drives (VFDs), which are devices that can't be had here: the program that plays
-' them. Each drive comes from a settings file (see sample_*.ini and Drive.vb).
+' them. Each drive comes from a settings file (see drive_*.ini and Drive.vb).
 '   USB drives:      offered to the USB toolkit stand-in (stubs/WinDriver) over TCP on loopback, at
 '                    VFD_USB_STANDIN ("host:port", default 127.0.0.1:15100); a drive that restarts
 '                    is detached and attached again in its new mode.

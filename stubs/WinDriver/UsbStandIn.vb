@@ -83,9 +83,11 @@ Namespace WD_API
                             If _fnDetach IsNot Nothing Then _fnDetach(pDev)
                         End If
                     Loop
-                Catch ex As Exception When Not _bDisposed
+                Catch ex As Exception
                     ' The stand-in is not up yet: try again shortly.
                 End Try
+                ' Dispose ends the read above and closes the devices itself.
+                If _bDisposed Then Exit Do
                 ' The bus is gone with the connection: so are its devices.
                 For Each pDev As Class_UsbDevice In _dictDevices.Values.ToList()
                     pDev.Close()
