@@ -863,7 +863,7 @@ Partial Class Form_Main
         'Form_Main
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(17!, 33!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(906, 585)
         Me.Controls.Add(Me.GroupBox_SelectInterface)
         Me.Controls.Add(Me.GroupBox_SelectTargetVFD)

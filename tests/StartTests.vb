@@ -44,4 +44,18 @@ Public Class StartTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub MainWindow_ReadAndInstallLieInsideTheWindow()
+        For Each eMode As ApplicationMode_e In {ApplicationMode_e.NormalMode, ApplicationMode_e.AdminMode}
+            Using oForm As Form_Main = NewMainWindow(eMode)
+                oForm.Show()
+                Application.DoEvents()
+                For Each oButton As Button In {oForm.Button_ReadVfdFile, oForm.Button_ExecuteUpdate}
+                    Dim oBounds As Rectangle = oForm.RectangleToClient(oButton.RectangleToScreen(oButton.ClientRectangle))
+                    Assert.True(oForm.ClientRectangle.Contains(oBounds), $"{eMode}: {oButton.Name} at {oBounds} lies outside {oForm.ClientRectangle}")
+                Next
+            End Using
+        Next
+    End Sub
+
 End Class
