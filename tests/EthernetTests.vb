@@ -77,15 +77,15 @@ Public Class EthernetTests
     Public Sub UnicastScan_ListsTheRangeAndKeepsItsSettings()
         Using oStandIn As DriveStandIn.StandIn = NewStandIn("eth1", "eth2")
             Using oForm As Form_Main = NewEthernetWindow()
-                Scan(oForm, Sub(oDialog) SetUnicast(oDialog, "198.51.100.20", "198.51.100.22", "24"))
-                Assert.Equal(2, oForm.DataGridView_VFD.RowCount)
+                Scan(oForm, Sub(oDialog) CType(Box(oDialog, "RadioButton_Unicast"), RadioButton).Checked = True)
+                Assert.Equal({"198.51.100.21", "198.51.100.22"}, oForm.DataGridView_VFD.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(4).Value)).OrderBy(Function(s) s).ToArray())
                 Using New MessageBoxAnswer(DialogResult.Yes)
                     oForm.Close()
                 End Using
             End Using
             Dim cRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
             Assert.Equal(1, cRegistry.GetRegistryData(REG_KEY, "EthernetSearchType"))
-            Assert.Equal("198.51.100.22", cRegistry.GetRegistryData(REG_KEY, "EthernetSearchIpAddr2"))
+            Assert.Equal("198.51.100.254", cRegistry.GetRegistryData(REG_KEY, "EthernetSearchIpAddr2"))
         End Using
     End Sub
 

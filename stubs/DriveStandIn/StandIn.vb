@@ -4,7 +4,8 @@
 '                    VFD_USB_STANDIN ("host:port", default 127.0.0.1:15100); a drive that restarts
 '                    is detached and attached again in its new mode.
 '   Ethernet drives: UDP port 5001 on each drive's own address (a request carries the 39-byte
-'                    header of Class_Ethernet, a reply the 41-byte one with the sequence number).
+'                    header of Class_Ethernet, a reply the 41-byte one with the sequence number);
+'                    a search sent to a network's broadcast address reaches every Ethernet drive.
 ' It prints one line per frame it handled. Typed commands: "unplug <name>", "plug <name>", "quit".
 '   usage: DriveStandIn <drive.ini> [<drive.ini> ...]
 Imports System.IO
@@ -84,11 +85,16 @@ Public Class StandIn
             RunThread(Sub() ServeEthernet(oUdp, oTarget))
         Next
         If _dictUdp.Count > 0 Then
-            Dim oBroadcast As New UdpClient()
-            oBroadcast.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
-            oBroadcast.Client.Bind(New IPEndPoint(IPAddress.Any, ETHERNET_PORT))
-            _lstUdp.Add(oBroadcast)
-            RunThread(Sub() ServeBroadcast(oBroadcast))
+            ' broadcasts only: a listener on the directed broadcast address (address Or Not mask) of each of the machine's IPv4 networks
+            For Each oBroadcastAddr As IPAddress In NetworkInformation.NetworkInterface.GetAllNetworkInterfaces().SelectMany(Function(n) n.GetIPProperties().UnicastAddresses) _
+                    .Where(Function(a) a.Address.AddressFamily = AddressFamily.InterNetwork) _
+                    .Select(Function(a) New IPAddress(a.Address.GetAddressBytes().Select(Function(b, i) CByte(b Or (a.IPv4Mask.GetAddressBytes()(i) Xor &HFF))).ToArray())).Distinct()
+                Dim oBroadcast As New UdpClient()
+                oBroadcast.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
+                oBroadcast.Client.Bind(New IPEndPoint(oBroadcastAddr, ETHERNET_PORT))
+                _lstUdp.Add(oBroadcast)
+                RunThread(Sub() ServeBroadcast(oBroadcast))
+            Next
         End If
 
         RunThread(Sub()
