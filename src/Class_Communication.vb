@@ -1129,11 +1129,11 @@ Public Class Class_Communication
         SleepDoEvents(10)
 
         '--- Bug Fix Ver08 NAK ---
-        If (aucRcvData(ND_HEADER_SIZE) = ControlCode_e.NAK) Then   '&H15 = NAK code (7)
+        If (aucRcvData Is Nothing) OrElse (aucRcvData(ND_HEADER_SIZE) = ControlCode_e.NAK) Then   '&H15 = NAK code (7)
             '--- Retry ---
             ulRcvDataSize = 1
-            ' A NAK to the first step resends the same frame once. The second step follows
-            ' whatever the answer was.
+            ' A NAK or no answer to the first step resends the same frame once. The second step
+            ' follows whatever the answer was.
             Call SendReceiveInv(aucSndData, ulSndDataSize, aucRcvData, ulRcvDataSize, 7, 2000)
             SleepDoEvents(10)
         End If

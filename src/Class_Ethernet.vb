@@ -153,6 +153,11 @@ Public Class Class_Ethernet
 		' carry the same value at 37 and 38.
 		aSendPacket(36) = CByte((Me._AppSeqNo And &HFF00) >> 8)
 	
+		' A timeout of 0 means the Timeout property.
+		If ulTimeout = 0 Then
+			ulTimeout = Me.Timeout
+		End If
+
 		' A new socket is opened for every request and closed afterwards, so each reply is read on
 		' the socket that sent its request.
 		OpenUdpPort(ulTimeout)
@@ -173,8 +178,7 @@ Public Class Class_Ethernet
 		If _UdpState.UdpClient Is Nothing Then Return Class_Communication.ErrorCode_e.VFD_COMMUNICATION_ERR
 	
 		Try
-			' ulTimeout is in milliseconds. With the default 0, WaitOne only checks whether the
-			' send has already completed.
+			' ulTimeout is in milliseconds.
 			If Not _UdpState.UdpClient.BeginSend(aSndData, aSndData.Length, IpAddr, REMOTE_UDP_PORT, AddressOf SendCallBack, _UdpState).AsyncWaitHandle.WaitOne(System.TimeSpan.FromMilliseconds(ulTimeout)) Then
 				Return Class_Communication.ErrorCode_e.VFD_TIMEOUT_ERR
 			End If

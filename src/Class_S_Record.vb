@@ -47,7 +47,7 @@ Public Class Class_S_Record
         End If
     End Function
 
-    Private Function CheckSRecord(ByRef sSRecod As String, ByRef sSCode As String, ByRef ucLength As Byte, ByRef ulAddr As UInteger, ByRef sData As String) As Boolean
+    Private Function CheckSRecord(ByRef sSRecod As String, ByRef sSCode As String, ByRef ucLength As UShort, ByRef ulAddr As UInteger, ByRef sData As String) As Boolean
         Dim bResult As Boolean
 
         bResult = False
@@ -59,21 +59,21 @@ Public Class Class_S_Record
             sSCode = sSRecod.Substring(0, 2)
             Select Case sSCode
                 Case "S1"
-                    ucLength = CByte(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
+                    ucLength = CUShort(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
                     If ucLength >= 8 Then
                         bResult = True
                         ulAddr = Convert.ToUInt32(sSRecod.Substring(4, 4), 16)
                         sData = sSRecod.Substring(8, sSRecod.Length - 10)
                     End If
                 Case "S2"
-                    ucLength = CByte(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
+                    ucLength = CUShort(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
                     If ucLength >= 10 Then
                         bResult = True
                         ulAddr = Convert.ToUInt32(sSRecod.Substring(4, 6), 16)
                         sData = sSRecod.Substring(10, sSRecod.Length - 12)
                     End If
                 Case "S3"
-                    ucLength = CByte(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
+                    ucLength = CUShort(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
                     If ucLength >= 12 Then
                         bResult = True
                         ulAddr = Convert.ToUInt32(sSRecod.Substring(4, 8), 16)
@@ -85,7 +85,7 @@ Public Class Class_S_Record
                     bResult = True
                 Case "S0"
                     bResult = True
-                    ucLength = CByte(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
+                    ucLength = CUShort(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
                     ulAddr = Convert.ToUInt32(sSRecod.Substring(4, 4), 16)
                     sData = sSRecod.Substring(8, sSRecod.Length - 10)
             End Select
@@ -141,7 +141,7 @@ Public Class Class_S_Record
 
     Public Function ReadSRecord(ByRef stFirmware As Class_VfdInfo.Firmware_t, ByRef cMemStream As IO.MemoryStream) As FlashErrCode
         Dim sReadLine As String
-        Dim ucLength As Byte = 0
+        Dim ucLength As UShort = 0
         Dim uiIndex As Integer
         Dim ulAddr As UInteger
         Dim sSCode As String = ""
@@ -246,7 +246,7 @@ Public Class Class_S_Record
         ' S1, up to 0xFFFFFF gives S2, otherwise S3.
         If stFirmware.stMotorola.ucDataFormat = 0 Then  'Default setting, need to select format and record length
             stFirmware.stMotorola.ucRecordLength = &H20
-            stFirmware.stMotorola.ucS0RecordLength = 3
+            stFirmware.stMotorola.ucS0RecordLength = 6
             Select Case (stFirmware.ulTopAddr + stFirmware.stData.aucPlainFirmware.Length)
                 Case Is <= &HFFFF&
                     stFirmware.stMotorola.ucDataFormat = 1
@@ -278,8 +278,8 @@ Public Class Class_S_Record
         End Select
 
         ' The count byte comes from ucS0RecordLength, not from the data length, so the two must be
-        ' kept consistent. Trailing nulls in aucS0Data are dropped.
-        sLine = "S0" + Hex(stFirmware.stMotorola.ucS0RecordLength \ 2).PadLeft(2, "0") + "0000" + System.Text.Encoding.UTF8.GetString(stFirmware.stMotorola.aucS0Data).TrimEnd({ControlChars.NullChar})
+        ' kept consistent. Trailing nulls in aucS0Data are dropped; no aucS0Data writes no text.
+        sLine = "S0" + Hex(stFirmware.stMotorola.ucS0RecordLength \ 2).PadLeft(2, "0") + "0000" + System.Text.Encoding.UTF8.GetString(If(stFirmware.stMotorola.aucS0Data, New Byte() {})).TrimEnd({ControlChars.NullChar})
         cWriter.WriteLine(sLine + MakeSRecordSum(sLine))
         sOrigin = ""
         sLine = ""

@@ -164,7 +164,7 @@ Public Class Class_Usb
         Dim uiReserved As UInteger = 0
         Dim eResult As Class_Communication.ErrorCode_e
 
-        On Error Resume Next
+        On Error GoTo ErrorExit
         ' A timeout of 0 means the default of 1000.
         If ulTimeout = 0 Then
             ulTimeout = 1000
@@ -250,6 +250,11 @@ Public Class Class_Usb
         End If
 
         SendReceive = Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS
+        Exit Function
+
+ErrorExit:
+        ' A transfer shorter than the header, or a copy or resize that fails, ends the exchange.
+        SendReceive = Class_Communication.ErrorCode_e.VFD_COMMUNICATION_ERR
     End Function
 
 End Class

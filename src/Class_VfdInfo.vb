@@ -89,8 +89,8 @@ Public Class Class_VfdInfo
     <Serializable()>
     Public Structure MotorolaFormat_t
         Dim ucDataFormat As Byte 'S1/S2/S3
-        Dim ucRecordLength As Byte
-        Dim ucS0RecordLength As Byte
+        Dim ucRecordLength As UShort
+        Dim ucS0RecordLength As UShort
         Dim aucS0Data() As Byte
     End Structure
 

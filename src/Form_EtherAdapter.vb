@@ -82,8 +82,8 @@ Public Class Form_EtherAdapter
     ''  備考      :
     ''─────────────────────────────────────────────────────────────────────────
     Private Sub Btn_OK_Click(sender As Object, e As EventArgs) Handles Button_OK.Click
-        ' With nothing selected EthernetAdapter keeps its values, yet Button_OK's DialogResult
-        ' still closes a modal dialog as OK.
+        ' With nothing selected EthernetAdapter keeps its values, and FormClosing keeps the dialog
+        ' open.
         If ComboBox_EthernetAdapter.SelectedItem Is Nothing Then
             Exit Sub
         End If
@@ -108,6 +108,13 @@ Public Class Form_EtherAdapter
                 Exit For
             End If
         Next
+    End Sub
+
+    Private Sub Form_EtherAdapter_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ' OK with no adapter selected is refused.
+        If DialogResult = DialogResult.OK AndAlso ComboBox_EthernetAdapter.SelectedItem Is Nothing Then
+            e.Cancel = True
+        End If
     End Sub
 
     Private Sub Form_EtherAdapter_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown

@@ -22,8 +22,9 @@ Public Class Form_Language
         InitializeComponent()
         Text = sCaption
 
-        _LanguageFileFolder = Path.GetDirectoryName(stLangData.sLanguageFilePath)
-        _LanguageFileName = Path.GetFileName(stLangData.sLanguageFilePath)
+        ' Names are kept relative to the language folder, as LoadLanguage combines them with it.
+        _LanguageFileFolder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, LANGUAGE_FOLDER)
+        _LanguageFileName = stLangData.sLanguageFilePath.Substring(_LanguageFileFolder.Length + 1)
 
         ComboBox1.Items.Clear()
         ComboBox1.DisplayMember = "Key"
@@ -35,9 +36,9 @@ Public Class Form_Language
 
         For Each sFilename As String In Directory.EnumerateFiles(_LanguageFileFolder, "*", SearchOption.AllDirectories)
             If GetLanguageName(sFilename, sLanguageName) Then
-                ' A later file declaring the same name replaces the earlier one, and only the bare
-                ' file name is kept, not its subfolder.
-                dictLanguages(sLanguageName) = Path.GetFileName(sFilename)
+                ' A later file declaring the same name replaces the earlier one. A file in a
+                ' subfolder keeps its subfolder.
+                dictLanguages(sLanguageName) = sFilename.Substring(_LanguageFileFolder.Length + 1)
             End If
         Next
 

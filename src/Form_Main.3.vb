@@ -233,15 +233,14 @@ Partial Public Class Form_Main
     End Sub
 
     Private Sub CreateCulumnCheckBox(ByVal sName As String, ByVal sHeaderText As String, ByVal iWidth As Integer, ByVal bReadOnly As Boolean)
-        Using iCol As DataGridViewColumn = New DataGridViewCheckBoxColumn()
-            With iCol
-                .HeaderText = sHeaderText
-                .DataPropertyName = sName
-                .Width = iWidth
-                .ReadOnly = bReadOnly
-            End With
-            DataGridView_VFD.Columns.Add(iCol)
-        End Using
+        Dim iCol As DataGridViewColumn = New DataGridViewCheckBoxColumn()
+        With iCol
+            .HeaderText = sHeaderText
+            .DataPropertyName = sName
+            .Width = iWidth
+            .ReadOnly = bReadOnly
+        End With
+        DataGridView_VFD.Columns.Add(iCol)
     End Sub
 
     Private Sub CreateCulumnText(ByVal sName As String, ByVal sHeaderText As String, ByVal iWidth As Integer, ByVal bReadOnly As Boolean)

@@ -89,7 +89,7 @@ Partial Public Class Form_Main
 
                         tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
                         InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8301US).ToString("X4") & ")")
-                        Return eReturnValue
+                        Return Class_Communication.ErrorCode_e.VFD_BOOT_NOT_SUPPORT_VFD
                 End Select
 
                 ' One 512-byte buffer is reused for every chunk. For a short final chunk only the

@@ -76,7 +76,7 @@ Public Class Form_SearchNode
             If (.SearchIpAddr1.Length = 0) Or (.SearchIpAddr2.Length = 0) Or (.SearchSubnetMask.Length = 0) Then
                 .SearchSubnetMask = .SubnetMask
                 Dim lSubnetMask As UInt32 = IpAddrValue(.SearchSubnetMask)
-                Dim lMaskSize As Int32
+                Dim lMaskSize As Int64
 
                 ' With an all-ones mask the size works out to 0 - 1 = -1, so the range becomes
                 ' just the adapter's own address.
@@ -92,7 +92,7 @@ Public Class Form_SearchNode
             End If
 
             Dim lSubnetMask32 As UInt32 = IpAddrValue(.SearchSubnetMask)
-            Dim lMaskSizeI32 As Int32 = CType(lSubnetMask32 Xor UInt32.MaxValue, Int64) - 1
+            Dim lMaskSizeI32 As Int64 = CType(lSubnetMask32 Xor UInt32.MaxValue, Int64) - 1
 
             ' -------------------------------
             ' 1個目のIPアドレス
@@ -117,7 +117,7 @@ Public Class Form_SearchNode
             Me.TextBox_IpAddress24.Text = Trim(Str(LimitValue(CType(lIpAddr32e And &HFF, Int64) >> 0, 0, 255, 0)))
 
             ' Maskの設定
-            Me.TextBox_MaskBit.Text = Trim(Str(LimitValue(GetMaskValue(.SearchSubnetMask), 16, 31, 0)))
+            Me.TextBox_MaskBit.Text = Trim(Str(LimitValue(GetMaskValue(.SearchSubnetMask), 16, 31, 24)))
 
             ' Timeout時間
             Me.TextBox_Timeout.Text = Trim(Str(LimitValue(.Timeout, 0, 60, 1)))
@@ -370,6 +370,7 @@ Public Class Form_SearchNode
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Me._VfdInformation = ProgressForm.VfdInformation
         End If
+        ProgressForm.Dispose()
         ProgressForm = Nothing
 SkyScan:
         Exit Sub

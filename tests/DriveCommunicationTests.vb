@@ -147,6 +147,9 @@ Public Class DriveCommunicationTests
             cBoot.InstallID = 1234
             Assert.Equal(ErrorCode_e.VFD_BOOT_NOT_SUPPORT_VFD, cBoot.BootJudgeModelInfo())
         End Using
+
+        ' No answer to the boot request (here no transport at all) is resent, not read
+        Assert.Equal(ErrorCode_e.WD_USBD_STATUS_SUCCESS, New Class_Communication().StartBootProgram())
     End Sub
 
     <Fact>
@@ -165,6 +168,20 @@ Public Class DriveCommunicationTests
                                                         oPeer.Send(aucBack, aucBack.Length, oFrom)
                                                     End Sub)
             Assert.Equal(ErrorCode_e.VFD_COMMUNICATION_ERR, cEther.SendReceive(aucRequest, aucReply, iSize, 2000))
+            oAnswer.Wait()
+
+            ' Without a timeout argument the Timeout property (1000 ms) is waited
+            oAnswer = Threading.Tasks.Task.Run(Sub()
+                                                   Dim oFrom As New Net.IPEndPoint(Net.IPAddress.Any, 0)
+                                                   Dim aucGot As Byte() = oPeer.Receive(oFrom)
+                                                   Dim aucBack(41) As Byte
+                                                   aucBack(37) = aucGot(35)
+                                                   aucBack(38) = aucGot(36)
+                                                   Threading.Thread.Sleep(100)
+                                                   oPeer.Send(aucBack, aucBack.Length, oFrom)
+                                               End Sub)
+            iSize = 1
+            Assert.Equal(ErrorCode_e.WD_USBD_STATUS_SUCCESS, cEther.SendReceive(aucRequest, aucReply, iSize))
             oAnswer.Wait()
 
             iSize = 1

@@ -59,7 +59,11 @@ Public Class EthernetTests
     <Fact>
     Public Sub BroadcastScan_ListsTheDrives_DuplicatesAndOtherNetworksCannotBeChecked()
         Using oStandIn As DriveStandIn.StandIn = NewStandIn("eth1", "eth2", DUPLICATE, OTHER_NETWORK), oForm As Form_Main = NewEthernetWindow()
-            Scan(oForm, Sub(oDialog) CType(Box(oDialog, "RadioButton_Broardcast"), RadioButton).Checked = True)
+            Dim lstProgress As New List(Of Form)
+            Using New DialogWatcher(Sub(oDialog) If oDialog.Name = "Form_SearchProgress" Then lstProgress.Add(oDialog))
+                Scan(oForm, Sub(oDialog) CType(Box(oDialog, "RadioButton_Broardcast"), RadioButton).Checked = True)
+            End Using
+            Assert.True(lstProgress.Single().IsDisposed)
 
             Dim lstRows As List(Of DataGridViewRow) = oForm.DataGridView_VFD.Rows.Cast(Of DataGridViewRow)().ToList()
             Assert.Equal({"198.51.100.21", "198.51.100.22", "198.51.100.22", "203.0.113.5"}, lstRows.Select(Function(r) CStr(r.Cells(4).Value)).OrderBy(Function(s) s).ToArray())
@@ -87,6 +91,20 @@ Public Class EthernetTests
             Assert.Equal(1, cRegistry.GetRegistryData(REG_KEY, "EthernetSearchType"))
             Assert.Equal("198.51.100.254", cRegistry.GetRegistryData(REG_KEY, "EthernetSearchIpAddr2"))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub SearchSettings_AMaskOutside16To31BitsShows24()
+        Class_Main.LoadLanguage(AppDomain.CurrentDomain.BaseDirectory)
+        Dim oWideMask As New Class_EthernetAdapter("pc0", "pc0", "", "10.0.0.1", "255.0.0.0")
+        Dim oZeroSearchMask As New Class_EthernetAdapter("pc0", "pc0", "", "198.51.100.1", "255.255.255.0") With {
+            .SearchIpAddr1 = "198.51.100.1", .SearchIpAddr2 = "198.51.100.254", .SearchSubnetMask = "0.0.0.0"}
+        For Each oAdapter As Class_EthernetAdapter In {oWideMask, oZeroSearchMask}
+            Using oDialog As New Form_SearchNode("Scan", Class_Main.gastLanguageData) With {.EthernetAdapter = oAdapter}
+                oDialog.Show()
+                Assert.Equal("24", Box(oDialog, "TextBox_MaskBit").Text)
+            End Using
+        Next
     End Sub
 
     <Fact>

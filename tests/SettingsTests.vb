@@ -8,25 +8,36 @@ Public Class SettingsTests
     <Fact>
     Public Sub LanguageChange_TheChosenFileIsLoadedAtTheNextStart()
         Dim cRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
-        Using oForm As Form_Main = NewMainWindow()
-            Dim oDialog As Form_Language = CType(GetType(Form_Main).GetField("_FormLang", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oForm), Form_Language)
-            Dim oCombo As ComboBox = CType(oDialog.Controls.Find("ComboBox1", True)(0), ComboBox)
-            oCombo.SelectedValue = "Japanese.ini"
-            RunHandler(oDialog, "Button_OK_Click")
-            Assert.Equal("Japanese.ini", oDialog.LanguageFileName)
-
-            ' What MenuItem_View_Language_Click stores before it restarts the program
-            cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", oDialog.LanguageFileName)
-        End Using
+        Dim sFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Class_Main.LANGUAGE_FOLDER)
+        Dim dialogOf = Function(oForm As Form_Main) CType(GetType(Form_Main).GetField("_FormLang", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oForm), Form_Language)
+        ' A language file may also lie in a subfolder of the language folder
+        Directory.CreateDirectory(Path.Combine(sFolder, "Extra"))
+        File.WriteAllText(Path.Combine(sFolder, "Extra", "Nihongo.ini"), File.ReadAllText(Path.Combine(sFolder, "Japanese.ini")).Replace("Name=日本語", "Name=Nihongo"))
         Try
-            Using oForm As Form_Main = NewMainWindow()
-                Assert.Equal("ja", GetIniValue(Class_Main.gastLanguageData.astLanguage, "Code"))
-                Assert.Equal("ファイル", oForm.MenuItem_File.Text)
-                Assert.Equal("VFDファイルを開く", oForm.MenuItem_File_Open.Text)
-                Assert.Equal("バージョン情報...", oForm.MenuItem_Help_About.Text)
-            End Using
+            For Each sFile As String In {"Japanese.ini", Path.Combine("Extra", "Nihongo.ini")}
+                Using oForm As Form_Main = NewMainWindow()
+                    Dim oDialog As Form_Language = dialogOf(oForm)
+                    Dim oCombo As ComboBox = CType(oDialog.Controls.Find("ComboBox1", True)(0), ComboBox)
+                    oCombo.SelectedValue = sFile
+                    RunHandler(oDialog, "Button_OK_Click")
+                    Assert.Equal(sFile, oDialog.LanguageFileName)
+
+                    ' What MenuItem_View_Language_Click stores before it restarts the program
+                    cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", oDialog.LanguageFileName)
+                End Using
+                Using oForm As Form_Main = NewMainWindow()
+                    Assert.Equal("ja", GetIniValue(Class_Main.gastLanguageData.astLanguage, "Code"))
+                    Assert.Equal("ファイル", oForm.MenuItem_File.Text)
+                    Assert.Equal("VFDファイルを開く", oForm.MenuItem_File_Open.Text)
+                    Assert.Equal("バージョン情報...", oForm.MenuItem_Help_About.Text)
+                    ' The dialog offers every language again, the loaded one chosen
+                    Assert.Equal(sFile, dialogOf(oForm).LanguageFileName)
+                    Assert.Equal(3, CType(dialogOf(oForm).Controls.Find("ComboBox1", True)(0), ComboBox).Items.Count)
+                End Using
+            Next
         Finally
             cRegistry.SetRegistryData(REG_KEY, "LanguageFileName", "")
+            Directory.Delete(Path.Combine(sFolder, "Extra"), True)
         End Try
     End Sub
 
