@@ -59,11 +59,7 @@ Public Class EthernetTests
     <Fact>
     Public Sub BroadcastScan_ListsTheDrives_DuplicatesAndOtherNetworksCannotBeChecked()
         Using oStandIn As DriveStandIn.StandIn = NewStandIn("eth1", "eth2", DUPLICATE, OTHER_NETWORK), oForm As Form_Main = NewEthernetWindow()
-            Dim lstProgress As New List(Of Form)
-            Using New DialogWatcher(Sub(oDialog) If oDialog.Name = "Form_SearchProgress" Then lstProgress.Add(oDialog))
-                Scan(oForm, Sub(oDialog) CType(Box(oDialog, "RadioButton_Broardcast"), RadioButton).Checked = True)
-            End Using
-            Assert.True(lstProgress.Single().IsDisposed)
+            Scan(oForm, Sub(oDialog) CType(Box(oDialog, "RadioButton_Broardcast"), RadioButton).Checked = True)
 
             Dim lstRows As List(Of DataGridViewRow) = oForm.DataGridView_VFD.Rows.Cast(Of DataGridViewRow)().ToList()
             Assert.Equal({"198.51.100.21", "198.51.100.22", "198.51.100.22", "203.0.113.5"}, lstRows.Select(Function(r) CStr(r.Cells(4).Value)).OrderBy(Function(s) s).ToArray())

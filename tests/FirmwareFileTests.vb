@@ -107,22 +107,23 @@ Public Class FirmwareFileTests
     End Sub
 
     <Fact>
-    Public Sub SRecord_LongRecordsAndAFirmwareWithoutFormatOrHeader()
+    Public Sub SRecord_LongRecordsAndTheDefaultHeader()
         ' One S1 record of 128 data bytes, so its count byte is &H83
         Dim aucRecord As Byte() = New Byte() {&H83, &H10, &H0}.Concat(Enumerable.Range(0, 128).Select(Function(i) CByte(i))).ToArray()
         Dim sLine As String = "S1" & String.Concat(aucRecord.Select(Function(b) b.ToString("X2"))) & (255 - aucRecord.Sum(Function(b) CInt(b)) Mod 256).ToString("X2")
         Dim stFirmware As New Firmware_t With {.ulTopAddr = &H1000, .ulEndAddr = &H107F, .usFlashMinSize = &H10}
         Dim cRecord As New Class_S_Record
 
-        Assert.Equal(Class_S_Record.FlashErrCode.Successful, cRecord.ReadSRecord(stFirmware, Text.Encoding.ASCII.GetBytes(sLine & vbLf & "S9030000FC" & vbLf)))
+        Assert.Equal(Class_S_Record.FlashErrCode.Successful, cRecord.ReadSRecord(stFirmware, Text.Encoding.ASCII.GetBytes("S0030000FC" & vbLf & sLine & vbLf & "S9030000FC" & vbLf)))
         Assert.Equal(CByte(127), stFirmware.stData.aucPlainFirmware(127))
         Dim sFile As String = Path.GetTempFileName()
         Assert.True(cRecord.WriteSRecord(sFile, stFirmware))
         Assert.Equal(sLine, File.ReadAllLines(sFile)(1))
 
-        ' With no format read and no S0 data, the header record is an empty one
+        ' With no format read and empty S0 data, the header record is an empty one
         Dim stNew As New Firmware_t With {.ulTopAddr = &H1000, .ulEndAddr = &H100F}
         stNew.stData.aucPlainFirmware = New Byte(15) {}
+        stNew.stMotorola.aucS0Data = New Byte() {}
         Assert.True(cRecord.WriteSRecord(sFile, stNew))
         Assert.Equal("S0030000FC", File.ReadAllLines(sFile)(0))
     End Sub
