@@ -159,27 +159,23 @@ Public Class DriveCommunicationTests
             Dim aucRequest As Byte() = Text.Encoding.ASCII.GetBytes("x")
             Dim aucReply As Byte() = Nothing
             Dim iSize As Integer = 1
-            Dim oAnswer = Threading.Tasks.Task.Run(Sub()
-                                                        Dim oFrom As New Net.IPEndPoint(Net.IPAddress.Any, 0)
-                                                        Dim aucGot As Byte() = oPeer.Receive(oFrom)
-                                                        Dim aucBack(41) As Byte
-                                                        aucBack(37) = CByte(aucGot(35) + 1)
-                                                        aucBack(38) = aucGot(36)
-                                                        oPeer.Send(aucBack, aucBack.Length, oFrom)
-                                                    End Sub)
+            ' The peer answers one request with its sequence number plus iShift, after iDelay ms
+            Dim answer = Function(iShift As Integer, iDelay As Integer) Threading.Tasks.Task.Run(
+                             Sub()
+                                 Dim oFrom As New Net.IPEndPoint(Net.IPAddress.Any, 0)
+                                 Dim aucGot As Byte() = oPeer.Receive(oFrom)
+                                 Dim aucBack(41) As Byte
+                                 aucBack(37) = CByte(aucGot(35) + iShift)
+                                 aucBack(38) = aucGot(36)
+                                 Threading.Thread.Sleep(iDelay)
+                                 oPeer.Send(aucBack, aucBack.Length, oFrom)
+                             End Sub)
+            Dim oAnswer = answer(1, 0)
             Assert.Equal(ErrorCode_e.VFD_COMMUNICATION_ERR, cEther.SendReceive(aucRequest, aucReply, iSize, 2000))
             oAnswer.Wait()
 
             ' Without a timeout argument the Timeout property (1000 ms) is waited
-            oAnswer = Threading.Tasks.Task.Run(Sub()
-                                                   Dim oFrom As New Net.IPEndPoint(Net.IPAddress.Any, 0)
-                                                   Dim aucGot As Byte() = oPeer.Receive(oFrom)
-                                                   Dim aucBack(41) As Byte
-                                                   aucBack(37) = aucGot(35)
-                                                   aucBack(38) = aucGot(36)
-                                                   Threading.Thread.Sleep(100)
-                                                   oPeer.Send(aucBack, aucBack.Length, oFrom)
-                                               End Sub)
+            oAnswer = answer(0, 100)
             iSize = 1
             Assert.Equal(ErrorCode_e.WD_USBD_STATUS_SUCCESS, cEther.SendReceive(aucRequest, aucReply, iSize))
             oAnswer.Wait()
