@@ -1,5 +1,4 @@
 Imports System.Collections.Concurrent
-Imports WDRVR
 
 Partial Public Class Form_Main
     Inherits System.Windows.Forms.Form

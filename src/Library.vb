@@ -3,7 +3,6 @@ Option Explicit On
 Imports Microsoft.Win32
 Imports System.Runtime.InteropServices
 Imports System.IO
-Imports WinDriver
 Imports System.Text.RegularExpressions
 Imports System.Diagnostics
 
