@@ -49,7 +49,6 @@ Public Class Class_Decrypt
         Dim ucCheckFile() As Byte = {86, 70, 68, 46, 70, 73, 76, 69}
 
         Dim ucKeyIV(0 To 15) As Byte
-        Dim usKeyIV_Sum As UInt16
 
         Dim ulDataPos As Integer
         Dim ulSize As Integer
@@ -57,8 +56,6 @@ Public Class Class_Decrypt
 
         Dim usDataType As UInt16
         Dim usVersion As UInt16
-
-        Dim tmpByte() As Byte = {0}
 
         Dim ulVfdEndPos As Integer
         Dim i As Integer
@@ -115,10 +112,8 @@ Public Class Class_Decrypt
                 If (GetData16(.aucHeader, 8) And 1) = 1 Then
                     ulCryptPos = GetData32(.aucHeader, 14) + GetData32(.aucHeader, 18)
                     ReDim aucPlainInfo(0)
-                    usKeyIV_Sum = 0
                     For j = 0 To 16 - 1
                         ucKeyIV(j) = .aucCBCIV(j + 8)
-                        usKeyIV_Sum += ucKeyIV(j)
                     Next j
 
                     Using Cipher As AesManaged = New AesManaged
@@ -356,10 +351,8 @@ Public Class Class_Decrypt
 
                     With stVfdFile.aucFirmwareData(i).stData
                         'ファームウェア復号化
-                        usKeyIV_Sum = 0
                         For j = 0 To 16 - 1
                             ucKeyIV(j) = .aucCBCIV(j)
-                            usKeyIV_Sum += ucKeyIV(j)
                         Next j
 
                         Using Cipher As AesManaged = New AesManaged

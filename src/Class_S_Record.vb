@@ -163,59 +163,55 @@ Public Class Class_S_Record
         Next
 
         cMemStream.Seek(0, IO.SeekOrigin.Begin)
-        Using cStreamReader As New IO.StreamReader(cMemStream, System.Text.Encoding.ASCII)
-            cMemStream.Seek(0, IO.SeekOrigin.Begin)
-            Using cReader As New IO.StreamReader(cMemStream, System.Text.Encoding.ASCII)
-                Do Until cReader.Peek() < 0
-                    'Divide fileData to lines
-                    sReadLine = cReader.ReadLine()
-                    If CheckSRecord(sReadLine, sSCode, ucLength, ulAddr, sData) Then
-                        Select Case sSCode
-                            Case "S0"                   'Filename
-                                stFirmware.stMotorola.ucS0RecordLength = ucLength
-                                ' aucS0Data holds the hex text itself as bytes, not decoded bytes,
-                                ' and WriteSRecord writes it back as text.
-                                ReDim stFirmware.stMotorola.aucS0Data(sData.Length)
-                                stFirmware.stMotorola.aucS0Data = System.Text.Encoding.UTF8.GetBytes(sData)
-                                _sS0Record = sData
-                            Case "S1", "S2", "S3"      'Composite firmware
-                                ' Format and record length come from the first data record only,
-                                ' and WriteSRecord reuses them.
-                                If stFirmware.stMotorola.ucDataFormat = 0 Then
-                                    stFirmware.stMotorola.ucDataFormat = CByte(sSCode.Substring(1, 1))
-                                End If
-                                If stFirmware.stMotorola.ucRecordLength = 0 Then
-                                    stFirmware.stMotorola.ucRecordLength = ucLength
-                                End If
-                                If sData.Length <> 0 Then                 'The line has data
-                                    ' Only records lying wholly inside ulTopAddr..ulEndAddr are
-                                    ' stored; others are skipped without error. ulMaxAddr is the
-                                    ' last byte written, e.g. 16 bytes at 0x1000 give 0x100F.
-                                    If Not (ulAddr < stFirmware.ulTopAddr Or ulAddr > stFirmware.ulEndAddr Or stFirmware.ulEndAddr < ulAddr + sData.Length / 2 - 1) Then
-                                        If (ulAddr + sData.Length / 2 - 1) > stFirmware.ulMaxAddr Then
-                                            stFirmware.ulMaxAddr = ulAddr + sData.Length() / 2 - 1
-                                        End If
-                                        If ulAddr < stFirmware.ulMinAddr Then
-                                            stFirmware.ulMinAddr = ulAddr
-                                        End If
-                                        MemorySet(stFirmware.stData.aucPlainFirmware, ulAddr, sData, stFirmware.ulTopAddr)
+        Using cReader As New IO.StreamReader(cMemStream, System.Text.Encoding.ASCII)
+            Do Until cReader.Peek() < 0
+                'Divide fileData to lines
+                sReadLine = cReader.ReadLine()
+                If CheckSRecord(sReadLine, sSCode, ucLength, ulAddr, sData) Then
+                    Select Case sSCode
+                        Case "S0"                   'Filename
+                            stFirmware.stMotorola.ucS0RecordLength = ucLength
+                            ' aucS0Data holds the hex text itself as bytes, not decoded bytes,
+                            ' and WriteSRecord writes it back as text.
+                            stFirmware.stMotorola.aucS0Data = System.Text.Encoding.UTF8.GetBytes(sData)
+                            _sS0Record = sData
+                        Case "S1", "S2", "S3"      'Composite firmware
+                            ' Format and record length come from the first data record only,
+                            ' and WriteSRecord reuses them.
+                            If stFirmware.stMotorola.ucDataFormat = 0 Then
+                                stFirmware.stMotorola.ucDataFormat = CByte(sSCode.Substring(1, 1))
+                            End If
+                            If stFirmware.stMotorola.ucRecordLength = 0 Then
+                                stFirmware.stMotorola.ucRecordLength = ucLength
+                            End If
+                            If sData.Length <> 0 Then                 'The line has data
+                                ' Only records lying wholly inside ulTopAddr..ulEndAddr are
+                                ' stored; others are skipped without error. ulMaxAddr is the
+                                ' last byte written, e.g. 16 bytes at 0x1000 give 0x100F.
+                                If Not (ulAddr < stFirmware.ulTopAddr Or ulAddr > stFirmware.ulEndAddr Or stFirmware.ulEndAddr < ulAddr + sData.Length / 2 - 1) Then
+                                    If (ulAddr + sData.Length / 2 - 1) > stFirmware.ulMaxAddr Then
+                                        stFirmware.ulMaxAddr = ulAddr + sData.Length() / 2 - 1
                                     End If
+                                    If ulAddr < stFirmware.ulMinAddr Then
+                                        stFirmware.ulMinAddr = ulAddr
+                                    End If
+                                    MemorySet(stFirmware.stData.aucPlainFirmware, ulAddr, sData, stFirmware.ulTopAddr)
                                 End If
-                        End Select
-                    Else
-                        ' Returns on the first bad line, leaving the buffer partly filled.
-                        ReadSRecord = FlashErrCode.ErrSRecord
-                        Exit Function
-                    End If
-                Loop
+                            End If
+                    End Select
+                Else
+                    ' Returns on the first bad line, leaving the buffer partly filled.
+                    ReadSRecord = FlashErrCode.ErrSRecord
+                    Exit Function
+                End If
+            Loop
 
-                'fit to Page size
-                stFirmware.ulMinAddr = stFirmware.ulMinAddr And (Not (stFirmware.usFlashMinSize - 1))
-                ' With page 0x100, a min of 0x1234 becomes 0x1200 and a max of 0x1234 becomes
-                ' 0x12FF.
-                stFirmware.ulMaxAddr = stFirmware.ulMaxAddr Or (stFirmware.usFlashMinSize - 1)
+            'fit to Page size
+            stFirmware.ulMinAddr = stFirmware.ulMinAddr And (Not (stFirmware.usFlashMinSize - 1))
+            ' With page 0x100, a min of 0x1234 becomes 0x1200 and a max of 0x1234 becomes
+            ' 0x12FF.
+            stFirmware.ulMaxAddr = stFirmware.ulMaxAddr Or (stFirmware.usFlashMinSize - 1)
 
-            End Using
         End Using
 
         ReadSRecord = FlashErrCode.Successful

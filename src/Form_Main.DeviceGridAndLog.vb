@@ -24,21 +24,10 @@ Partial Public Class Form_Main
     Private Sub UpdateDataGridView()
         Dim lstRowIndex As Integer
         Dim lstColIndex As Object
-        Dim sFileVersion1 As UInteger
-        Dim sFileVersion2 As UInteger
         Dim i As Integer
-
-        sFileVersion1 = Library.RomNo2Value(TBox_Version1.Text)
-        sFileVersion2 = Library.RomNo2Value(TBox_Version2.Text)
 
         With DataGridView_VFD
             For lstRowIndex = 1 To .RowCount
-                Dim sSoft00 As Integer
-                Dim sLocal00 As Integer
-                Dim sSoft01 As Integer
-                Dim sLocal01 As Integer
-                Dim sSoft02 As Integer
-                Dim sLocal02 As Integer
                 Dim ucVarsion As Byte
                 Dim j As Integer
                 Dim ulVfdVersion As UInteger

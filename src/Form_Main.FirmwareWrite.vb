@@ -62,7 +62,6 @@ Partial Public Class Form_Main
 
         Dim tUCodeData As Byte()
         Dim ulAddress As UInteger
-        Dim ulLength As UInteger
         Dim usReadLength As UShort
         Dim ucData As Byte()
         ' Boot code is written only for drives that support decryption. Others go straight to the
@@ -165,15 +164,8 @@ func_exit:
         Dim usLast As UShort
         Dim eReturnValue As Class_Communication.ErrorCode_e
         Dim ulAddress As UInteger
-        Dim usLength As UInteger
-        Dim ulCurrentAddress As UInteger
-        Dim usSendLength As UInteger
-        Dim usBlockCount As UInteger
         Dim ucData As Byte()
-        Dim usTimes As UInteger
         Dim ulSleepStart As Long
-        Dim usSleepTime As Long
-        Dim eAreaResult As UInteger
         Dim eAreaBaseResult As Class_VfdInfo.InstallArea_e
         Dim sAreaText As String
         Dim sProgress As String
@@ -243,7 +235,6 @@ func_exit:
         ' timer.
         usLast = &HFFFF
         ulSleepStart = Environment.TickCount
-        usSleepTime = Environment.TickCount - ulSleepStart
 
         Do
             eReturnValue = tVfdInfo.VfdComm.BootCommandStatus(tCmdStatus)
@@ -477,7 +468,6 @@ func_exit:
 
             usLast = &HFFFF
             ulSleepStart = Environment.TickCount
-            usSleepTime = Environment.TickCount - ulSleepStart
 
             Do
                 eReturnValue = tVfdInfo.VfdComm.BootCommandStatus(tCmdStatus)

@@ -202,27 +202,7 @@ Partial Public Class Form_Main
     'ネットワーク探しボタン押下
     '----------------------------------------------------------------------
     Private Sub Btn_Scan_Click(sender As Object, e As EventArgs) Handles Button_NetworkScan.Click, MenuItem_Interface_ScanNetwork.Click
-        Dim aucRecvData As Byte()
-        Dim aucTxData As Byte()
-        Dim aucData As Byte()
-        Dim aucFrRecvData As Byte()
-        Dim aStr As String()
-
         Dim tDeviceInfo As Class_VfdInfo
-        Dim tFrSwVersion As Class_VfdInfo.SwVersion_t()
-        Dim tFbSwVersion As Class_VfdInfo.SwVersion_t()
-        Dim uiRetryCnt As UInteger
-
-        ReDim aucRecvData(0)
-        ReDim aucTxData(0)
-        ReDim aucData(0)
-        ReDim aucFrRecvData(0)
-
-        ReDim tFrSwVersion(3)
-        ReDim tFbSwVersion(3)
-        ReDim aStr(1)
-
-        Dim aDevice As NetworkInterface() = NetworkInterface.GetAllNetworkInterfaces
 
         '無関係のコンポーネントを無効　start
         Call ChangeControl(False, ChangeControl_e.CONTRL_SCAN)

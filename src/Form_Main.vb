@@ -109,8 +109,6 @@ Partial Public Class Form_Main
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
         Dim cRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
 
-        Dim ApplicationVersion = cRegistry.GetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "ApplicationVersion")
-
         ' The splash is shown only when the stored flag is true. If it is false, the flag is set
         ' to 1 so the next normal start shows it. A language change clears the flag before
         ' restarting, so the restart skips the splash once.

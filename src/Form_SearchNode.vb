@@ -91,9 +91,6 @@ Public Class Form_SearchNode
                 End If
             End If
 
-            Dim lSubnetMask32 As UInt32 = IpAddrValue(.SearchSubnetMask)
-            Dim lMaskSizeI32 As Int64 = CType(lSubnetMask32 Xor UInt32.MaxValue, Int64) - 1
-
             ' -------------------------------
             ' 1個目のIPアドレス
             ' -------------------------------
