@@ -666,7 +666,7 @@ Public Class Class_Communication
             SleepDoEvents(10)
             If eStatus = ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
                 ' A success status already means ulRcvSize was at least 18.
-                If aucRcvData(4) = ControlCode_e.STX Then
+                If aucRcvData(ND_HEADER_SIZE) = ControlCode_e.STX Then
                     Exit For
                 End If
             End If
@@ -762,14 +762,14 @@ Public Class Class_Communication
             ' which may be 0 or come from a boot probe. GetSwVersion, GetSerialNumber,
             ' GetEthernetStatus and the boot commands depend on this code, so this call has to
             ' come first.
-            Select Case (_VfdBasicInfo.ulVfdCode And &HF0000000UI)
-                Case &H10000000UI
+            Select Case (_VfdBasicInfo.ulVfdCode And Class_VfdInfo.MODEL_MASK)
+                Case Class_VfdInfo.MODEL_A800
                     _usMachineCode = VfdMachineCode.ID_A800
-                Case &H20000000UI
+                Case Class_VfdInfo.MODEL_F800
                     _usMachineCode = VfdMachineCode.ID_F800
-                Case &H30000000UI
+                Case Class_VfdInfo.MODEL_E800
                     _usMachineCode = VfdMachineCode.ID_E800
-                Case &H40000000UI
+                Case Class_VfdInfo.MODEL_D800
                     _usMachineCode = VfdMachineCode.ID_D800
             End Select
             ' Without a model table the name is built from the codes alone.
@@ -1125,7 +1125,7 @@ Public Class Class_Communication
         Dim aucDat() As Byte = Encoding.UTF8.GetBytes(VFD_START_BOOT_DAT1)
         Call CreateSendData(AppType_e.APP_TYPE_VFD, _ucStationNo, aucCmd, aucDat, aucSndData, ulSndDataSize)
         ulRcvDataSize = 1
-        Call SendReceiveInv(aucSndData, ulSndDataSize, aucRcvData, ulRcvDataSize, 7, 2000)
+        Call SendReceiveInv(aucSndData, ulSndDataSize, aucRcvData, ulRcvDataSize, 7, TIME_OUT_2000ms)
         SleepDoEvents(10)
 
         '--- Bug Fix Ver08 NAK ---
@@ -1134,7 +1134,7 @@ Public Class Class_Communication
             ulRcvDataSize = 1
             ' A NAK or no answer to the first step resends the same frame once. The second step
             ' follows whatever the answer was.
-            Call SendReceiveInv(aucSndData, ulSndDataSize, aucRcvData, ulRcvDataSize, 7, 2000)
+            Call SendReceiveInv(aucSndData, ulSndDataSize, aucRcvData, ulRcvDataSize, 7, TIME_OUT_2000ms)
             SleepDoEvents(10)
         End If
 
@@ -1143,7 +1143,7 @@ Public Class Class_Communication
         aucDat = Encoding.UTF8.GetBytes(VFD_START_BOOT_DAT2)
         Call CreateSendData(AppType_e.APP_TYPE_VFD, _ucStationNo, aucCmd, aucDat, aucSndData, ulSndDataSize)
         ulRcvDataSize = 1
-        Call SendReceiveInv(aucSndData, ulSndDataSize, aucRcvData, ulRcvDataSize, 7, 2000)
+        Call SendReceiveInv(aucSndData, ulSndDataSize, aucRcvData, ulRcvDataSize, 7, TIME_OUT_2000ms)
         SleepDoEvents(10)
 
         'Command 8F0D Data D8ABCD
@@ -1158,7 +1158,7 @@ Public Class Class_Communication
         Call CreateSendData(AppType_e.APP_TYPE_VFD, _ucStationNo, aucCmd, aucDat, aucSndData, ulSndDataSize)
         ' The last step passes 0 in and expects only the 4 header bytes.
         ulRcvDataSize = 0
-        Call SendReceiveInv(aucSndData, ulSndDataSize, aucRcvData, ulRcvDataSize, 4, 2000)
+        Call SendReceiveInv(aucSndData, ulSndDataSize, aucRcvData, ulRcvDataSize, 4, TIME_OUT_2000ms)
         SleepDoEvents(10)
 
         StartBootProgram = ErrorCode_e.WD_USBD_STATUS_SUCCESS
@@ -1619,13 +1619,13 @@ JudgeSendA5:
                 Select Case _usMachineCode
 
                     Case VfdMachineCode.ID_A800
-                        .ulVfdCode = &H10000000UI
+                        .ulVfdCode = Class_VfdInfo.MODEL_A800
                     Case VfdMachineCode.ID_F800
-                        .ulVfdCode = &H20000000UI
+                        .ulVfdCode = Class_VfdInfo.MODEL_F800
                     Case VfdMachineCode.ID_E800
-                        .ulVfdCode = &H30000000UI
+                        .ulVfdCode = Class_VfdInfo.MODEL_E800
                     Case VfdMachineCode.ID_D800
-                        .ulVfdCode = &H40000000UI
+                        .ulVfdCode = Class_VfdInfo.MODEL_D800
                 End Select
 
                 '----- ModelNoに設定する --------
@@ -1659,32 +1659,32 @@ JudgeSendA5:
                     ' Below boot version 0x15, ID_A800 and ID_F800 get the same code with top
                     ' nibble F and the same name. GetVfdModelString handles nibble F together with
                     ' nibbles 1 and 2.
-                    _VfdBasicInfo.ulVfdCode = &HF0000000UI
+                    _VfdBasicInfo.ulVfdCode = Class_VfdInfo.MODEL_AF800_BOOT
                     _VfdBasicInfo.sModelName = "FR-A800/F800 series"
                 Else
-                    _VfdBasicInfo.ulVfdCode = &H10000000UI
+                    _VfdBasicInfo.ulVfdCode = Class_VfdInfo.MODEL_A800
                     _VfdBasicInfo.sModelName = "FR-A800 series"
                 End If
             Case VfdMachineCode.ID_F800
                 If (_BootVersion(BOOT_VERSION_1) < &H15) Then
-                    _VfdBasicInfo.ulVfdCode = &HF0000000UI
+                    _VfdBasicInfo.ulVfdCode = Class_VfdInfo.MODEL_AF800_BOOT
                     _VfdBasicInfo.sModelName = "FR-A800/F800 series"
                 Else
-                    _VfdBasicInfo.ulVfdCode = &H20000000UI
+                    _VfdBasicInfo.ulVfdCode = Class_VfdInfo.MODEL_F800
                     _VfdBasicInfo.sModelName = "FR-F800 series"
                 End If
             Case VfdMachineCode.ID_E800
                 If _BootVersion(BOOT_VERSION_1) < &H69 Then
                     ' Below 0x69 the code uses top nibble E, which has no case in
                     ' GetVfdModelString, so only the shared suffixes apply.
-                    _VfdBasicInfo.ulVfdCode = &HE0000000UI
+                    _VfdBasicInfo.ulVfdCode = Class_VfdInfo.MODEL_E800_BOOT
                     _VfdBasicInfo.sModelName = "FR-E800 series"
                 Else
-                    _VfdBasicInfo.ulVfdCode = &H30000000UI
+                    _VfdBasicInfo.ulVfdCode = Class_VfdInfo.MODEL_E800
                     _VfdBasicInfo.sModelName = "FR-E800 series"
                 End If
             Case VfdMachineCode.ID_D800
-                _VfdBasicInfo.ulVfdCode = &H40000000UI
+                _VfdBasicInfo.ulVfdCode = Class_VfdInfo.MODEL_D800
                 _VfdBasicInfo.sModelName = "FR-D800 series"
         End Select
     End Sub
@@ -1743,9 +1743,9 @@ JudgeSendA5:
         ' Boot mode fills only serial slot 1; slot 0 keeps whatever was stored. A first byte of
         ' 0xFF means no serial, as in GetSerialNumber.
         If (aucRcvData(10) = &HFFUI) Then   '0xFF
-            _sSerialNo(1) = ""
+            _sSerialNo(CommandIndex_e.MODEL_COMM_SERIAL) = ""
         Else
-            _sSerialNo(1) = GetStringData(aucRcvData, 10, 16)
+            _sSerialNo(CommandIndex_e.MODEL_COMM_SERIAL) = GetStringData(aucRcvData, 10, 16)
         End If
 
         Return lStatus
@@ -2149,7 +2149,7 @@ JudgeSendA5:
         Dim ucVoltage2 As Byte
 
         '==========================================
-        ucModel = (stVfdBasicInfo.ulVfdCode And &HF0000000UI) >> 28    'Machine code
+        ucModel = (stVfdBasicInfo.ulVfdCode And Class_VfdInfo.MODEL_MASK) >> 28    'Machine code
         ucJisoku = (stVfdBasicInfo.ulVfdCode And &HFF0000UI) >> 16     'Additional code
         ucVoltage1 = stVfdBasicInfo.ucVfdVoltage And &HFUS             'Voltage code
         ucVoltage2 = stVfdBasicInfo.ucVfdVoltage And &HF0US            'for SC Voltage
@@ -2264,7 +2264,7 @@ JudgeSendA5:
         ' voltage byte into bits 0–7: code 0x30020000 with voltage 0x01 gives 0x30201. Key 2 is
         ' the code's low byte shifted up by 8 plus AddCode1: low byte 0x08 with AddCode1 1 gives
         ' 0x0801.
-        ulCode1 = ((stVfdBasicInfo.ulVfdCode And &HF0000000UI) >> 12) Or
+        ulCode1 = ((stVfdBasicInfo.ulVfdCode And Class_VfdInfo.MODEL_MASK) >> 12) Or
             ((stVfdBasicInfo.ulVfdCode And &HFF0000UI) >> 8) Or
             stVfdBasicInfo.ucVfdVoltage
         'Voltage for SC
@@ -2348,10 +2348,10 @@ JudgeSendA5:
         ' Series key 2 keeps only bits 24–27: code 0x44000000 gives 0x40000, which appends "-EPA"
         ' on machine nibble 4.
         ucSeriesNo2 = (stVfdBasicInfo.ulVfdCode And &HF000000UI) >> 8
-        ucMachineCode = stVfdBasicInfo.ulVfdCode And &HF0000000UI
+        ucMachineCode = stVfdBasicInfo.ulVfdCode And Class_VfdInfo.MODEL_MASK
 
         Select Case ucMachineCode
-            Case &H30000000UI                                 '30:FR E800
+            Case Class_VfdInfo.MODEL_E800                     '30:FR E800
                 Select Case ucSeriesNo1
                     Case &H0UI  '00：E800(SA)
                         sVfdCode.Append("-1")
@@ -2386,7 +2386,7 @@ JudgeSendA5:
                         sVfdCode.Append("SCEPC")
                 End Select
 
-            Case &H40000000UI
+            Case Class_VfdInfo.MODEL_D800
                 Select Case ucSeriesNo2
                     Case &H40000UI
                         sVfdCode.Append("-EPA")
@@ -2398,7 +2398,7 @@ JudgeSendA5:
         Select Case ucMachineCode
             ' Top nibble F, the placeholder set by BootSetBasicInfo, shares the suffix table of
             ' nibbles 1 and 2.
-            Case &HF0000000UI, &H10000000UI, &H20000000UI '10：A800FR
+            Case Class_VfdInfo.MODEL_AF800_BOOT, Class_VfdInfo.MODEL_A800, Class_VfdInfo.MODEL_F800 '10：A800FR
                 Select Case ucSeriesNo1
                     Case &H0UI  '00：A800
                         sVfdCode.Append("-1")
@@ -2645,7 +2645,7 @@ JudgeSendA5:
     ''' </summary>
     Private Function SendReceiveInv(ByRef aucSndData() As Byte, ByVal ulSndSize As Integer,
                                     ByRef aucRcvData() As Byte, ByRef ulRcvSize As Integer,
-                                    ByVal ulExpectedRcvSize As UInt32, Optional ByVal ulTimeOut As Integer = 2000) As ErrorCode_e
+                                    ByVal ulExpectedRcvSize As UInt32, Optional ByVal ulTimeOut As Integer = TIME_OUT_2000ms) As ErrorCode_e
         Dim eStatus As ErrorCode_e = ErrorCode_e.WD_USBD_STATUS_SUCCESS
         ' With COMM_TYPE_NONE nothing is sent. The caller's 1 stays in ulRcvSize and fails the
         ' header-size check below as VFD_COMMUNICATION_ERR.
@@ -2697,7 +2697,7 @@ JudgeSendA5:
 
         ' NAK is tested before the length, so a short NAK reply reports VFD_BASE_ERR (VFD_NAK_ERR)
         ' rather than a size error.
-        Select Case CType(aucRcvData(4), Library.ControlCode)
+        Select Case CType(aucRcvData(ND_HEADER_SIZE), Library.ControlCode)
             Case Library.ControlCode.NAK
                 Return ErrorCode_e.VFD_BASE_ERR
 
@@ -2718,7 +2718,7 @@ JudgeSendA5:
     ''' </summary>
     Private Function SendReceiveUpdate(ByRef aucSndData() As Byte, ByVal ulSndSize As Integer,
                                        ByRef aucRcvData() As Byte, ByRef ulRcvSize As Integer,
-                                       ByVal ulExpectedRcvSize As UInt32, Optional ByVal ulTimeOut As Integer = 2000) As ErrorCode_e
+                                       ByVal ulExpectedRcvSize As UInt32, Optional ByVal ulTimeOut As Integer = TIME_OUT_2000ms) As ErrorCode_e
         Dim eStatus As ErrorCode_e = ErrorCode_e.WD_USBD_STATUS_SUCCESS
         Dim usError As UInt16
         ' With COMM_TYPE_NONE nothing is sent. The caller's 1 in ulRcvSize is below every expected
@@ -2765,7 +2765,7 @@ JudgeSendA5:
         ' Byte 4 equal to UpdateControlCode_e.NAK (0x81) means the request was rejected. The
         ' 16-bit error word at bytes 10–11, high byte first, is added to VFD_BASE_ERR, so 0x4005
         ' becomes VFD_BOOT_PRG_VERIFY_ERR.
-        If aucRcvData(ND_HEADER_SIZE) = &H81 Then
+        If aucRcvData(ND_HEADER_SIZE) = UpdateControlCode_e.NAK Then
             'Get Error Code
             usError = (CInt(aucRcvData(10)) << 8) Or aucRcvData(11)
             Return ErrorCode_e.VFD_BASE_ERR + usError

@@ -82,14 +82,14 @@ Public Class Class_Decrypt
             End If
 
             'VFD.INFOデータタイプチェック
-            usDataType = GetData16(tmpData, 8) And &HF000US
-            If usDataType <> &HF000US Then
+            usDataType = GetData16(tmpData, 8) And Class_VfdInfo.FileDataType_e.Mask
+            If usDataType <> Class_VfdInfo.FileDataType_e.VfdInfo Then
                 Return Class_VfdInfo.AppErrorCode_e.Error_Decrypt_VfdInfo_DataType
             End If
 
             'VFD.INFOx.xx バージョンチェック
-            usVersion = GetData16(tmpData, 8) And &HF00US
-            If usVersion < &H300US Then
+            usVersion = GetData16(tmpData, 8) And Class_VfdInfo.FileFormat_e.Mask
+            If usVersion < Class_VfdInfo.FileFormat_e.Version3 Then
                 Return Class_VfdInfo.AppErrorCode_e.Error_Decrypt_VfdInfo_FileVersion
             End If
 
@@ -109,7 +109,7 @@ Public Class Class_Decrypt
                 ulDataPos += ulSize
 
                 '暗号化されたデータの復号化
-                If (GetData16(.aucHeader, 8) And 1) = 1 Then
+                If (GetData16(.aucHeader, 8) And Class_VfdInfo.CryptFlag_e.Mask) = Class_VfdInfo.CryptFlag_e.CryptData Then
                     ulCryptPos = GetData32(.aucHeader, 14) + GetData32(.aucHeader, 18)
                     ReDim aucPlainInfo(0)
                     For j = 0 To 16 - 1
@@ -146,7 +146,7 @@ Public Class Class_Decrypt
                 ulDataPos += ulSize
 
                 'EEPROM Data
-                If usVersion >= &H400US Then
+                If usVersion >= Class_VfdInfo.FileFormat_e.Version4 Then
                     ulSize = GetData32(.aucHeader, 30)
                     ReDim .aucEepromData(0 To ulSize - 1)
                     Array.Copy(tmpData, ulDataPos, .aucEepromData, 0, ulSize)
@@ -177,7 +177,7 @@ Public Class Class_Decrypt
                 Next i
 
                 'EEPROMデータコピー
-                If usVersion >= &H400US Then
+                If usVersion >= Class_VfdInfo.FileFormat_e.Version4 Then
                     ulInfoPos = 0
                     usDataSize = GetData16(.stData.aucEepromData, ulInfoPos)
                     ReDim .astEepromData(0 To usDataSize - 1)
@@ -204,30 +204,30 @@ Public Class Class_Decrypt
 
                         'VFD.FILE チェック
                         If CmpArrayData(.aucHeader, ucCheckFile, ucCheckFile.Length) = False Then
-                            Return CType(&H2400 + i,
+                            Return CType(Class_VfdInfo.AppErrorCode_e.Error_Decrypt_Firmware_ID + i,
                                              Class_VfdInfo.AppErrorCode_e)
                         End If
 
                         'VFD.FILEデータタイプチェック
-                        usDataType = GetData16(.aucHeader, 8) And &HF000US
-                        If usDataType <> &HC000US And
-                       usDataType <> &HD000US Then
-                            Return CType(&H2500 + i,
+                        usDataType = GetData16(.aucHeader, 8) And Class_VfdInfo.FileDataType_e.Mask
+                        If usDataType <> Class_VfdInfo.FileDataType_e.FirmwareWithCrc And
+                       usDataType <> Class_VfdInfo.FileDataType_e.FirmwareNoCrc Then
+                            Return CType(Class_VfdInfo.AppErrorCode_e.Error_Decrypt_Firmware_DataType + i,
                                              Class_VfdInfo.AppErrorCode_e)
                         End If
 
                         'VFD.FILE x.xx バージョンチェック
-                        usVersion = GetData16(.aucHeader, 8) And &HF00US
-                        If usVersion < &H300US Then
-                            Return CType(&H2500 + i,
+                        usVersion = GetData16(.aucHeader, 8) And Class_VfdInfo.FileFormat_e.Mask
+                        If usVersion < Class_VfdInfo.FileFormat_e.Version3 Then
+                            Return CType(Class_VfdInfo.AppErrorCode_e.Error_Decrypt_Firmware_DataType + i,
                                              Class_VfdInfo.AppErrorCode_e)
                         End If
 
                         'CRCチェックフラグ
-                        Select Case GetData16(.aucHeader, 8) And &HF000
-                            Case &HC000
+                        Select Case GetData16(.aucHeader, 8) And Class_VfdInfo.FileDataType_e.Mask
+                            Case Class_VfdInfo.FileDataType_e.FirmwareWithCrc
                                 stVfdFile.aucFirmwareData(i).bCrcCheck = True
-                            Case &HD000
+                            Case Class_VfdInfo.FileDataType_e.FirmwareNoCrc
                                 stVfdFile.aucFirmwareData(i).bCrcCheck = False
                             Case Else
                                 stVfdFile.aucFirmwareData(i).bCrcCheck = True
@@ -310,14 +310,14 @@ Public Class Class_Decrypt
                 End If
 
                 'VFD.Signatureデータタイプチェック
-                usDataType = GetData16(.aucHeader, 8) And &HF000US
-                If usDataType <> &HE000US Then
+                usDataType = GetData16(.aucHeader, 8) And Class_VfdInfo.FileDataType_e.Mask
+                If usDataType <> Class_VfdInfo.FileDataType_e.Signature Then
                     Return Class_VfdInfo.AppErrorCode_e.Error_Decrypt_Signature_DataType
                 End If
 
                 'VFD.Signature x.xx バージョンチェック
-                usVersion = GetData16(.aucHeader, 8) And &HF00US
-                If usVersion < &H300US Then
+                usVersion = GetData16(.aucHeader, 8) And Class_VfdInfo.FileFormat_e.Mask
+                If usVersion < Class_VfdInfo.FileFormat_e.Version3 Then
                     Return Class_VfdInfo.AppErrorCode_e.Error_Decrypt_Signature_DataType
                 End If
 

@@ -107,7 +107,7 @@ Public Class Class_Usb
                                 Case Class_Communication.ControlCode_e.NAK
                                     ' NAK errors are 0x10000000 plus the two-byte code at offset
                                     ' 7.
-                                    DataSendReceive = CType(&H10000000& + Library.GetUintData(aucRcvData, 7, 2), Class_Communication.ErrorCode_e)
+                                    DataSendReceive = CType(Class_Communication.ErrorCode_e.VFD_BASE_ERR + Library.GetUintData(aucRcvData, 7, 2), Class_Communication.ErrorCode_e)
                                     Exit Function
                                 ' Only the low byte of the computed checksum is compared with the
                                 ' value in the last two bytes.
@@ -135,7 +135,7 @@ Public Class Class_Usb
                                     ' The update NAK code is bytes 10 and 11, high byte first:
                                     ' 0x01, 0x23 give 0x10000123. Other update replies and all
                                     ' USB-type replies pass unchecked.
-                                    DataSendReceive = CType(&H10000000 + aucRcvData(10) * 256 + aucRcvData(11), Class_Communication.ErrorCode_e)
+                                    DataSendReceive = CType(Class_Communication.ErrorCode_e.VFD_BASE_ERR + aucRcvData(10) * 256 + aucRcvData(11), Class_Communication.ErrorCode_e)
                                     Exit Function
                             End Select
                         End If
@@ -167,7 +167,7 @@ Public Class Class_Usb
         On Error GoTo ErrorExit
         ' A timeout of 0 means the default of 1000.
         If ulTimeout = 0 Then
-            ulTimeout = 1000
+            ulTimeout = Class_Communication.TIME_OUT_1000ms
         End If
         ' 64-byte packet buffer: the header plus 61 payload bytes.
         ReDim aucUsbHeader(USB_HEADER_SIZE + MAX_PACKET_SIZE - USB_HEADER_SIZE - 1)

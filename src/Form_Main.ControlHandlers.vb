@@ -95,18 +95,18 @@ Partial Public Class Form_Main
 
         'DataGridView更新
         With DataGridView_VFD
-            .Columns(4).Visible = True
-            .Columns(3).Visible = False
+            .Columns(ColumnIndex_e.IpAddress).Visible = True
+            .Columns(ColumnIndex_e.UsbLocation).Visible = False
             If Class_Main.geInstallerMode = Class_VfdInfo.ApplicationMode_e.AdminMode Then
-                .Columns(6).Visible = True
-                .Columns(7).Visible = True
-                .Columns(8).Visible = True
-                .Columns(9).Visible = True
+                .Columns(ColumnIndex_e.Version1).Visible = True
+                .Columns(ColumnIndex_e.Version2).Visible = True
+                .Columns(ColumnIndex_e.Version3).Visible = True
+                .Columns(ColumnIndex_e.Version4).Visible = True
             Else
-                .Columns(6).Visible = False
-                .Columns(7).Visible = False
-                .Columns(8).Visible = False
-                .Columns(9).Visible = False
+                .Columns(ColumnIndex_e.Version1).Visible = False
+                .Columns(ColumnIndex_e.Version2).Visible = False
+                .Columns(ColumnIndex_e.Version3).Visible = False
+                .Columns(ColumnIndex_e.Version4).Visible = False
             End If
         End With
 
@@ -341,12 +341,12 @@ Partial Public Class Form_Main
             If .VfdComm.VfdMode = Class_Communication.VfdMode_e.MODE_BOOT Then
                 .VfdComm.BootReadSerialInfo(Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS)
             Else
-                .VfdComm.GetSerialNumber(1, Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS)
+                .VfdComm.GetSerialNumber(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL, Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS)
             End If
 
             'List作成済みのDeviceに追加されたDeviceと一致するSerialNumberがあるか探す
             'UpdateDataGridViewもしくはCreateDataGridViewItem後にUserDeviceAttach関数へ入ってきた場合
-            If SearchDevice(.VfdComm(1), _lstVfdInfo, iRowIdx) OrElse SearchDeviceUSB(.VfdComm.VfdUSB.Location, _lstVfdInfo, iRowIdx) Then
+            If SearchDevice(.VfdComm(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL), _lstVfdInfo, iRowIdx) OrElse SearchDeviceUSB(.VfdComm.VfdUSB.Location, _lstVfdInfo, iRowIdx) Then
                 'Already connected Device
                 With _lstVfdInfo.Item(iRowIdx)
                     .VfdComm.VfdUSB = Nothing
@@ -362,8 +362,8 @@ Partial Public Class Form_Main
                         .VfdComm.GetVfdInfo(eGetDevInfoErrorCode)
                         .VfdComm.GetSwVersion(eGetDevInfoErrorCode)
                         .VfdComm.GetDriveStatus(eGetDevInfoErrorCode)
-                        .VfdComm.GetSerialNumber(1, eGetDevInfoErrorCode)
-                        .VfdComm.GetSerialNumber(0, eGetDevInfoErrorCode)
+                        .VfdComm.GetSerialNumber(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL, eGetDevInfoErrorCode)
+                        .VfdComm.GetSerialNumber(Class_Communication.CommandIndex_e.MODEL_COMM_NO_DIFFERENT, eGetDevInfoErrorCode)
                         .DeviceStatus = Class_VfdInfo.DeviceStatus_e.VfdMode
                     End If
                 End With
@@ -373,7 +373,7 @@ Partial Public Class Form_Main
                 Device = New Class_VfdInfo
                 With Device
                     .VfdComm.VfdModelNameData = Class_Main.gastVfdModelName
-                    .VfdComm.InstallID = 3509
+                    .VfdComm.InstallID = Class_Communication.INSTALL_ID_STD
                     .VfdComm.VfdUSB = Nothing
                     .VfdComm.VfdUSB = cUsb
                     .VfdComm.CheckVfdMode(Class_Communication.VfdCommType_e.COMM_TYPE_USB)
@@ -395,8 +395,8 @@ Partial Public Class Form_Main
                         .VfdComm.GetVfdInfo(eGetDevInfoErrorCode)
                         .VfdComm.GetSwVersion(eGetDevInfoErrorCode)
                         .VfdComm.GetDriveStatus(eGetDevInfoErrorCode)
-                        .VfdComm.GetSerialNumber(1, eGetDevInfoErrorCode)
-                        .VfdComm.GetSerialNumber(0, eGetDevInfoErrorCode)
+                        .VfdComm.GetSerialNumber(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL, eGetDevInfoErrorCode)
+                        .VfdComm.GetSerialNumber(Class_Communication.CommandIndex_e.MODEL_COMM_NO_DIFFERENT, eGetDevInfoErrorCode)
                         .StatusMsg = ""
                         .DeviceStatus = Class_VfdInfo.DeviceStatus_e.VfdMode
 
@@ -618,7 +618,7 @@ Partial Public Class Form_Main
         'WriteProtectedはCheckBox操作不可
         If RBtn_Ethernet.Checked = True Then
             If _lstVfdInfo.Item(iVfdInfoIndex).VfdComm.VfdEthernet.IpAddrDuplicate = True Then
-                DataGridView_VFD.Item(0, iRow).Value = False
+                DataGridView_VFD.Item(ColumnIndex_e.CheckBox, iRow).Value = False
                 Return False
             End If
         End If
@@ -627,7 +627,7 @@ Partial Public Class Form_Main
         If Class_Main.geInstallerMode <> Class_VfdInfo.ApplicationMode_e.AdminMode _
             And _bForceProgramMode = False Then
             If _lstVfdInfo.Item(iVfdInfoIndex).InstallAvailable = False Then
-                DataGridView_VFD.Item(0, iRow).Value = False
+                DataGridView_VFD.Item(ColumnIndex_e.CheckBox, iRow).Value = False
                 Return False
             End If
         End If
@@ -687,10 +687,10 @@ Partial Public Class Form_Main
         If CheckBoxEnabled(e.RowIndex) = False Then Exit Sub
 
         '目的のCheckBoxCell.Valueに対する処理
-        If CBool(DataGridView_VFD.Rows(e.RowIndex).Cells(0).Value) Then
-            DataGridView_VFD.Rows(e.RowIndex).Cells(0).Value = False
+        If CBool(DataGridView_VFD.Rows(e.RowIndex).Cells(ColumnIndex_e.CheckBox).Value) Then
+            DataGridView_VFD.Rows(e.RowIndex).Cells(ColumnIndex_e.CheckBox).Value = False
         Else
-            DataGridView_VFD.Rows(e.RowIndex).Cells(0).Value = True
+            DataGridView_VFD.Rows(e.RowIndex).Cells(ColumnIndex_e.CheckBox).Value = True
         End If
 
         'ExecuteUpdateのEnable判定

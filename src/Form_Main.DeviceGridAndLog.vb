@@ -92,9 +92,9 @@ Partial Public Class Form_Main
                             ' These two exact ModelCode1 values make the device installable even
                             ' when no model code matched. They also undo the Ethernet and power
                             ' blocks set inside the loop above.
-                            If (_lstVfdInfo(i).VfdComm.ModelCode1 = &HF0000000UI) Then
+                            If (_lstVfdInfo(i).VfdComm.ModelCode1 = Class_VfdInfo.MODEL_AF800_BOOT) Then
                                 _lstVfdInfo(i).InstallAvailable = True
-                            ElseIf (_lstVfdInfo(i).VfdComm.ModelCode1 = &HE0000000UI) Then
+                            ElseIf (_lstVfdInfo(i).VfdComm.ModelCode1 = Class_VfdInfo.MODEL_E800_BOOT) Then
                                 _lstVfdInfo(i).InstallAvailable = True
                             End If
 
@@ -158,15 +158,14 @@ Partial Public Class Form_Main
                         If RBtn_Ethernet.Checked Then
                             If _lstVfdInfo(i).VfdComm.VfdEthernet.IpAddrDuplicate Or _lstVfdInfo(i).VfdComm.VfdEthernet.IsCommunicationEnable = False Then 'IP重複なのか？
                                 _lstVfdInfo(i).InstallAvailable = False
-                                ' Cell indexes follow the column order built in
-                                ' CreateDataGridViewItem: 0 check box, 2 serial, 3 USB location, 4
-                                ' IP address, 10 status.
-                                DataGridView_VFD.Rows(lstRowIndex - 1).Cells(4).Style.ForeColor = Color.FromArgb(255, 0, 0)
-                                DataGridView_VFD.Rows(lstRowIndex - 1).Cells(0).Value = False
+                                ' ColumnIndex_e follows the column order built in
+                                ' CreateDataGridViewItem.
+                                DataGridView_VFD.Rows(lstRowIndex - 1).Cells(ColumnIndex_e.IpAddress).Style.ForeColor = Color.FromArgb(255, 0, 0)
+                                DataGridView_VFD.Rows(lstRowIndex - 1).Cells(ColumnIndex_e.CheckBox).Value = False
                                 If _lstVfdInfo(i).VfdComm.VfdEthernet.IpAddrDuplicate Then
-                                    DataGridView_VFD.Rows(lstRowIndex - 1).Cells(10).Value = Library.GetIniValue(Class_Main.gastLanguageData.astUpdateStatusMessage, "UpdateStatus_Duplicate", "")
+                                    DataGridView_VFD.Rows(lstRowIndex - 1).Cells(ColumnIndex_e.UpdateStatus).Value = Library.GetIniValue(Class_Main.gastLanguageData.astUpdateStatusMessage, "UpdateStatus_Duplicate", "")
                                 Else
-                                    DataGridView_VFD.Rows(lstRowIndex - 1).Cells(10).Value = Library.GetIniValue(Class_Main.gastLanguageData.astUpdateStatusMessage, "UpdateStatus_OtherNW", "")
+                                    DataGridView_VFD.Rows(lstRowIndex - 1).Cells(ColumnIndex_e.UpdateStatus).Value = Library.GetIniValue(Class_Main.gastLanguageData.astUpdateStatusMessage, "UpdateStatus_OtherNW", "")
                                 End If
                             End If
 
@@ -177,7 +176,7 @@ Partial Public Class Form_Main
                                      Class_Communication.VfdMachineCode.ID_B2B,
                                      Class_Communication.VfdMachineCode.ID_F800
                                     _lstVfdInfo(i).InstallAvailable = False
-                                    DataGridView_VFD.Rows(lstRowIndex - 1).Cells(0).Value = False
+                                    DataGridView_VFD.Rows(lstRowIndex - 1).Cells(ColumnIndex_e.CheckBox).Value = False
                                 Case Else
                                     'nop
                             End Select
@@ -276,13 +275,13 @@ Partial Public Class Form_Main
     End Sub
 
     ''' <summary>
-    ''' Matches the device serial against cell 2 first, then falls back to the IP or USB cell for
-    ''' the current mode. usIndex is written only on a match.
+    ''' Matches the device serial against the serial cell first, then falls back to the IP or USB
+    ''' cell for the current mode. usIndex is written only on a match.
     ''' </summary>
     Private Function SearchDataGridView(ByVal cVfdComm As Class_Communication, ByRef cDataGridView As DataGridView, ByRef usIndex As Integer) As Boolean
         With cDataGridView
             For i As Integer = 1 To .RowCount
-                If .Rows(i - 1).Cells(2).Value.ToString = cVfdComm(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL) Then
+                If .Rows(i - 1).Cells(ColumnIndex_e.SerialNumber).Value.ToString = cVfdComm(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL) Then
                     usIndex = (i - 1)
                     Return True
                 End If
@@ -296,7 +295,7 @@ Partial Public Class Form_Main
     Private Function SearchDataGridViewEther(ByVal sIpAddress As String, ByRef cDataGridView As DataGridView, ByRef usIndex As Integer) As Boolean
         With cDataGridView
             For i As Integer = 1 To .RowCount
-                If .Rows(i - 1).Cells(4).Value.ToString = sIpAddress Then
+                If .Rows(i - 1).Cells(ColumnIndex_e.IpAddress).Value.ToString = sIpAddress Then
                     usIndex = (i - 1)
                     Return True
                 End If
@@ -308,7 +307,7 @@ Partial Public Class Form_Main
     Private Function SearchDataGridViewUSB(ByVal sUsbPort As String, ByRef cDataGridView As DataGridView, ByRef usIndex As Integer) As Boolean
         With cDataGridView
             For i As Integer = 1 To .RowCount
-                If .Rows(i - 1).Cells(3).Value.ToString = sUsbPort Then
+                If .Rows(i - 1).Cells(ColumnIndex_e.UsbLocation).Value.ToString = sUsbPort Then
                     usIndex = (i - 1)
                     Return True
                 End If
@@ -352,20 +351,20 @@ Partial Public Class Form_Main
         Return If(RBtn_Ethernet.Checked, SearchDeviceEther(cItem.SubItems(4).Text, lstVfdInfo, usIndex), SearchDeviceUSB(cItem.SubItems(3).Text, lstVfdInfo, usIndex))
     End Function
     ''' <summary>
-    ''' The serial number in cell 2 is tried first. An empty serial or no match falls back to the IP
+    ''' The serial number cell is tried first. An empty serial or no match falls back to the IP
     ''' address in Ethernet mode, or the USB location otherwise.
     ''' </summary>
     Private Function SearchDevice(ByVal cItem As System.Windows.Forms.DataGridViewRow, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef usIndex As Integer) As Boolean
-        If cItem.Cells(2).Value.ToString.Length > 0 Then
+        If cItem.Cells(ColumnIndex_e.SerialNumber).Value.ToString.Length > 0 Then
             For i As Integer = 1 To lstVfdInfo.Count
-                If lstVfdInfo(i - 1).VfdComm(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL) = cItem.Cells(2).Value.ToString Then
+                If lstVfdInfo(i - 1).VfdComm(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL) = cItem.Cells(ColumnIndex_e.SerialNumber).Value.ToString Then
                     usIndex = i - 1
                     Return True
                 End If
             Next
         End If
 
-        Return If(_RBtn_Ethernet.Checked, SearchDeviceEther(cItem.Cells(4).Value.ToString, lstVfdInfo, usIndex), SearchDeviceUSB(cItem.Cells(3).Value.ToString, lstVfdInfo, usIndex))
+        Return If(_RBtn_Ethernet.Checked, SearchDeviceEther(cItem.Cells(ColumnIndex_e.IpAddress).Value.ToString, lstVfdInfo, usIndex), SearchDeviceUSB(cItem.Cells(ColumnIndex_e.UsbLocation).Value.ToString, lstVfdInfo, usIndex))
     End Function
 
     ''' <summary>
@@ -439,8 +438,8 @@ Partial Public Class Form_Main
                 .MacAddr = ""
                 .IpAddr = ""
                 .SubnetMask = ""
-                .Timeout = 1
-                .ResetWaitTime = 5
+                .Timeout = DEFAULT_ETHERNET_TIMEOUT
+                .ResetWaitTime = DEFAULT_ETHERNET_RESET_WAITTIME
                 .SearchIpAddr1 = ""
                 .SearchIpAddr2 = ""
                 .SearchSubnetMask = ""

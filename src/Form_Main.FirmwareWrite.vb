@@ -25,15 +25,15 @@ Partial Public Class Form_Main
         End If
 
         ' Update InstallID
-        tVfdInfo.VfdComm.InstallID = &HDB5
+        tVfdInfo.VfdComm.InstallID = Class_Communication.INSTALL_ID_STD
         iFirmWareSize = _tVfdFile.aucFirmwareData.Length
 
-        ' Takes each entry's InstallID in turn and stops at the first &H7AD. With no such entry
-        ' the last entry's ID stays, and an empty file leaves &HDB5.
+        ' Takes each entry's InstallID in turn and stops at the first INSTALL_ID_BOOT. With no such
+        ' entry the last entry's ID stays, and an empty file leaves INSTALL_ID_STD.
         For i As Integer = 1 To iFirmWareSize
             tVfdInfo.VfdComm.InstallID = _tVfdFile.aucFirmwareData(i - 1).usInstallID
 
-            If tVfdInfo.VfdComm.InstallID = &H7AD Then
+            If tVfdInfo.VfdComm.InstallID = Class_Communication.INSTALL_ID_BOOT Then
                 Exit For
             End If
         Next
@@ -46,7 +46,7 @@ Partial Public Class Form_Main
         eReturnValue = tVfdInfo.VfdComm.BootReadModelInfo()
         If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
             tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8200US).ToString("X4") & ")")
+            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_VFD_Info_Rd).ToString("X4") & ")")
             Return eReturnValue
         End If
 
@@ -56,7 +56,7 @@ Partial Public Class Form_Main
 
         If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
             tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8300US).ToString("X4") & ")")
+            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Judge_VFD_Info0).ToString("X4") & ")")
             Return eReturnValue
         End If
 
@@ -86,7 +86,7 @@ Partial Public Class Form_Main
                     Case Else
 
                         tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                        InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8301US).ToString("X4") & ")")
+                        InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Judge_VFD_Info1).ToString("X4") & ")")
                         Return Class_Communication.ErrorCode_e.VFD_BOOT_NOT_SUPPORT_VFD
                 End Select
 
@@ -108,7 +108,7 @@ Partial Public Class Form_Main
 
                     If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
                         tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                        InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8302US).ToString("X4") & ")")
+                        InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Judge_VFD_Info2).ToString("X4") & ")")
                         Return eReturnValue
                     End If
                 Next
@@ -186,7 +186,7 @@ func_exit:
         If tVfdInfo.DecryptAvailable = False And geInstallerMode = Class_VfdInfo.ApplicationMode_e.NormalMode Then
 
             tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_NotSupport", "") & "(#" & Convert.ToUInt16(&H7000US).ToString("X4") & ")")
+            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_NotSupport", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Not_Supported_VFD).ToString("X4") & ")")
             Return Class_Communication.ErrorCode_e.VFD_BOOT_NOT_SUPPORT_VFD
 
         End If
@@ -201,7 +201,7 @@ func_exit:
             tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
             ' Codes read "(#" + four hex digits + "." + area, e.g. "(#8400.3)" for area 3. Trim
             ' removes the leading space Str puts before a positive number.
-            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8400US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Com_Set).ToString("X4") & "." & Trim(Str(eArea)) & ")")
             Return Class_Communication.ErrorCode_e.VFD_BOOT_CMD_SET_ERR
 
         End If
@@ -212,7 +212,7 @@ func_exit:
         If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
 
             tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8500US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Com_Start).ToString("X4") & "." & Trim(Str(eArea)) & ")")
             Return Class_Communication.ErrorCode_e.VFD_BOOT_CMD_START_ERR
 
         End If
@@ -226,7 +226,7 @@ func_exit:
         If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
 
             tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8600US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Flash_Clr0).ToString("X4") & "." & Trim(Str(eArea)) & ")")
             Return Class_Communication.ErrorCode_e.VFD_BOOT_FLASH_CLEAR_ERR
 
         End If
@@ -241,7 +241,7 @@ func_exit:
 
             If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
                 tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8601US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Flash_Clr1).ToString("X4") & "." & Trim(Str(eArea)) & ")")
                 Return Class_Communication.ErrorCode_e.VFD_BOOT_READ_STATUS_ERR
             End If
 
@@ -249,7 +249,7 @@ func_exit:
             ' is done.
             If tCmdStatus.RunState = &HFF Then
                 tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8602US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Flash_Clr2).ToString("X4") & "." & Trim(Str(eArea)) & ")")
                 Return Class_Communication.ErrorCode_e.VFD_BOOT_FLASH_CLEAR_ERR
             End If
 
@@ -264,7 +264,7 @@ func_exit:
                 ' erase that keeps advancing never times out.
                 If Environment.TickCount - ulSleepStart > 5000 Then
                     tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                    InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8603US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+                    InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Flash_Clr3).ToString("X4") & "." & Trim(Str(eArea)) & ")")
                     Return Class_Communication.ErrorCode_e.VFD_BOOT_FLASH_CLEAR_ERR
                 End If
             End If
@@ -359,7 +359,7 @@ func_exit:
                             eReturnValue = tVfdInfo.VfdComm.BootWriteVerifyData(ulAddress, usSendAddr, ucData)
                             If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
                                 tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8700US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+                                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Update0).ToString("X4") & "." & Trim(Str(eArea)) & ")")
                                 Return Class_Communication.ErrorCode_e.VFD_BOOT_PRG_VERIFY_ERR
                             End If
 
@@ -421,7 +421,7 @@ func_exit:
 
                             If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
                                 tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8701US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+                                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Update1).ToString("X4") & "." & Trim(Str(eArea)) & ")")
                                 Return Class_Communication.ErrorCode_e.VFD_BOOT_PROGRAM_ERR
                             End If
 
@@ -431,7 +431,7 @@ func_exit:
                             eReturnValue = tVfdInfo.VfdComm.BootVerifyData(ulAddress, ucData)
                             If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
                                 tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8702US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+                                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Update2).ToString("X4") & "." & Trim(Str(eArea)) & ")")
                                 Return Class_Communication.ErrorCode_e.VFD_BOOT_VERIFY_ERR
                             End If
 
@@ -446,7 +446,7 @@ func_exit:
 
         Else
             tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_NotSupport", "") & "(#" & Convert.ToUInt16(&H7000US).ToString("X4") & ")")
+            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_NotSupport", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Not_Supported_VFD).ToString("X4") & ")")
             Return Class_Communication.ErrorCode_e.VFD_BOOT_NOT_SUPPORT_VFD
 
         End If
@@ -462,7 +462,7 @@ func_exit:
 
             If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
                 tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8800US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+                InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_CRC_Chk0).ToString("X4") & "." & Trim(Str(eArea)) & ")")
                 Return Class_Communication.ErrorCode_e.VFD_BOOT_CRC_CHECK_ERR
             End If
 
@@ -474,13 +474,13 @@ func_exit:
 
                 If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
                     tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                    InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8801US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+                    InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_CRC_Chk1).ToString("X4") & "." & Trim(Str(eArea)) & ")")
                     Return Class_Communication.ErrorCode_e.VFD_BOOT_READ_STATUS_ERR
                 End If
 
                 If tCmdStatus.RunState = &HFF Then
                     tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                    InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8802US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+                    InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_CRC_Chk2).ToString("X4") & "." & Trim(Str(eArea)) & ")")
                     Return Class_Communication.ErrorCode_e.VFD_BOOT_CRC_CHECK_ERR
                 End If
 
@@ -491,7 +491,7 @@ func_exit:
                 Else
                     If Environment.TickCount - ulSleepStart > 5000 Then
                         tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-                        InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8803US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+                        InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_CRC_Chk3).ToString("X4") & "." & Trim(Str(eArea)) & ")")
                         Return Class_Communication.ErrorCode_e.VFD_BOOT_CRC_CHECK_ERR
                     End If
                 End If
@@ -513,7 +513,7 @@ func_exit:
 
         If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
             tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8900US).ToString("X4") & "." & Trim(Str(eArea)) & ")")
+            InstallProgress(iIndex, sAreaText & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Com_End).ToString("X4") & "." & Trim(Str(eArea)) & ")")
             Return Class_Communication.ErrorCode_e.VFD_BOOT_CMD_END_ERR
         End If
 
@@ -560,7 +560,7 @@ func_exit:
 
         If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
             tVfdInfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
-            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(&H8A00US).ToString("X4") & ")")
+            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Inv_Rst0).ToString("X4") & ")")
             Return eReturnValue
         End If
 

@@ -40,8 +40,8 @@ Partial Public Class Form_Main
 
         If iCheckCount = 0 Then
             Using cMsgBox As New Class_MsgBox(Me)
-                ' The code is shown as hex with four digits: &H5000 gives "(ERR#5000)".
-                MessageBox.Show(Library.GetIniValue(Class_Main.gastLanguageData.astMainWindow, "DialogMessage_09", "") & "(ERR#" & Convert.ToUInt16(&H5000US).ToString("X4") & ")", Library.GetIniValue(Class_Main.gastLanguageData.astMainWindow, "DialogCaption_09", ""), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                ' The code is shown as hex with four digits: Error_VFD_Not_Selected gives "(ERR#5000)".
+                MessageBox.Show(Library.GetIniValue(Class_Main.gastLanguageData.astMainWindow, "DialogMessage_09", "") & "(ERR#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_VFD_Not_Selected).ToString("X4") & ")", Library.GetIniValue(Class_Main.gastLanguageData.astMainWindow, "DialogCaption_09", ""), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 Exit Sub
             End Using
         End If
@@ -74,7 +74,7 @@ Partial Public Class Form_Main
         ' This exit comes before any grid, sort or flag change, so only the flag needs resetting.
         If RBtn_Ethernet.Checked AndAlso Not UpdateEthernetAdapter(_tEthernetAdapter) Then
             Using cMsgBox As New Class_MsgBox(Me)
-                MessageBox.Show(Library.GetIniValue(Class_Main.gastLanguageData.astMainWindow, "DialogMessage_10", "") & "(ERR#" & Convert.ToUInt16(&H3000US).ToString("X4") & ")", Library.GetIniValue(Class_Main.gastLanguageData.astMainWindow, "DialogCaption_10", ""), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                MessageBox.Show(Library.GetIniValue(Class_Main.gastLanguageData.astMainWindow, "DialogMessage_10", "") & "(ERR#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_No_Ethernet_Adapter).ToString("X4") & ")", Library.GetIniValue(Class_Main.gastLanguageData.astMainWindow, "DialogCaption_10", ""), MessageBoxButtons.OK, MessageBoxIcon.Hand)
             End Using
             _eInstallFlag = InstallStatus_e.Wait
             Exit Sub
@@ -92,9 +92,9 @@ Partial Public Class Form_Main
         ' to a USB run. Only Area1 over Ethernet sends 1024-byte blocks; everything else sends
         ' 512.
         For i As Integer = 0 To _tVfdFile.aucFirmwareData.Length - 1
-            _tVfdFile.aucFirmwareData(i).usSendBlockSize = 512
+            _tVfdFile.aucFirmwareData(i).usSendBlockSize = Class_VfdInfo.BLOCK_SIZE_512
             If RBtn_Ethernet.Checked And _tVfdFile.aucFirmwareData(i).eArea = Class_VfdInfo.InstallArea_e.Area1 Then
-                _tVfdFile.aucFirmwareData(i).usSendBlockSize = 1024
+                _tVfdFile.aucFirmwareData(i).usSendBlockSize = Class_VfdInfo.BLOCK_SIZE_1024
             End If
         Next
 

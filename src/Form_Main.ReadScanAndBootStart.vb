@@ -114,7 +114,7 @@ Partial Public Class Form_Main
 
             ' Every firmware block size is set to 512 after decryption, whatever the file held.
             For icount As Integer = 0 To _tVfdFile.aucFirmwareData.Length - 1
-                _tVfdFile.aucFirmwareData(icount).usSendBlockSize = 512     'ブロックサイズを指定し直す。
+                _tVfdFile.aucFirmwareData(icount).usSendBlockSize = BLOCK_SIZE_512     'ブロックサイズを指定し直す。
             Next
 
             'ファイル情報を表示
@@ -272,8 +272,8 @@ Partial Public Class Form_Main
                                 tDeviceInfo.VfdComm.GetVfdInfo(errCode)                 ' インバータの型名(AU)とBoot/OS1バージョンを取得。
                                 tDeviceInfo.VfdComm.GetSwVersion(errCode)               ' OSバージョンを取得
                                 tDeviceInfo.VfdComm.GetDriveStatus(errCode)             ' ドライブの状態(モード)を取得
-                                tDeviceInfo.VfdComm.GetSerialNumber(1, errCode)         ' シリアル番号の設定(present)
-                                tDeviceInfo.VfdComm.GetSerialNumber(0, errCode)         ' シリアル番号の設定(expected)
+                                tDeviceInfo.VfdComm.GetSerialNumber(CommandIndex_e.MODEL_COMM_SERIAL, errCode)         ' シリアル番号の設定(present)
+                                tDeviceInfo.VfdComm.GetSerialNumber(CommandIndex_e.MODEL_COMM_NO_DIFFERENT, errCode)         ' シリアル番号の設定(expected)
 
                                 tDeviceInfo.VfdComm.GetEthernetStatus(0, errCode)    ' Ethernet設定を取得
                             End If
@@ -383,10 +383,10 @@ Partial Public Class Form_Main
             ' which columns are hidden.
             If geInstallerMode = ApplicationMode_e.AdminMode Then
                 ' 上級者モードの場合
-                DataGridView_VFD.Columns(6).Visible = bEnable
-                DataGridView_VFD.Columns(7).Visible = bEnable
-                DataGridView_VFD.Columns(8).Visible = bEnable
-                DataGridView_VFD.Columns(9).Visible = bEnable
+                DataGridView_VFD.Columns(ColumnIndex_e.Version1).Visible = bEnable
+                DataGridView_VFD.Columns(ColumnIndex_e.Version2).Visible = bEnable
+                DataGridView_VFD.Columns(ColumnIndex_e.Version3).Visible = bEnable
+                DataGridView_VFD.Columns(ColumnIndex_e.Version4).Visible = bEnable
             End If
         End If
     End Sub
@@ -443,8 +443,8 @@ Partial Public Class Form_Main
                     tVfdInfo.VfdComm.GetVfdInfo(eRet)                 ' インバータの型名(AU)とBoot/OS1バージョンを取得。
                     tVfdInfo.VfdComm.GetSwVersion(eRet)               ' OSバージョンを取得
                     tVfdInfo.VfdComm.GetDriveStatus(eRet)             ' ドライブの状態(モード)を取得
-                    tVfdInfo.VfdComm.GetSerialNumber(1, eRet)         ' シリアル番号の設定(present)
-                    tVfdInfo.VfdComm.GetSerialNumber(0, eRet)         ' シリアル番号の設定(expected)
+                    tVfdInfo.VfdComm.GetSerialNumber(CommandIndex_e.MODEL_COMM_SERIAL, eRet)         ' シリアル番号の設定(present)
+                    tVfdInfo.VfdComm.GetSerialNumber(CommandIndex_e.MODEL_COMM_NO_DIFFERENT, eRet)         ' シリアル番号の設定(expected)
 
                     tVfdInfo.VfdComm.GetEthernetStatus(0, eRet)    ' Ethernet設定を取得
                 End If
@@ -600,7 +600,7 @@ Partial Public Class Form_Main
                 Dim FR_E800_Flag As Boolean = False
                 ' The test looks at the top four bits of ModelCode1 only. Example: &H3012ABCD And
                 ' &HF0000000 = &H30000000 matches.
-                If ((tVfdInfo.VfdComm.ModelCode1 And &HF0000000UI) = &H30000000UI) Then
+                If ((tVfdInfo.VfdComm.ModelCode1 And MODEL_MASK) = MODEL_E800) Then
                     For j As Integer = 1 To _tVfdFile.aucFirmwareData.Length
                         If _tVfdFile.aucFirmwareData(j - 1).eArea = Class_VfdInfo.InstallArea_e.Area3 Or _tVfdFile.aucFirmwareData(j - 1).eArea = Class_VfdInfo.InstallArea_e.Area19 Then
                             FR_E800_Flag = True
@@ -627,7 +627,7 @@ Partial Public Class Form_Main
                     'もし、設定した時間(12)以内に起動できなければ、アドペーターが切断してしまい
                     Dim FR_E800_Set As Boolean = False
                     'GW300_VERを確定する
-                    If ((tVfdInfo.VfdComm.ModelCode1 And &HF0000000UI) = &H30000000UI) AndAlso IsNumeric(tVfdInfo.VfdComm.VfdVersion(0).sLocalVersion) AndAlso Convert.ToDouble(tVfdInfo.VfdComm.VfdVersion(0).sLocalVersion) >= 2.06 Then
+                    If ((tVfdInfo.VfdComm.ModelCode1 And MODEL_MASK) = MODEL_E800) AndAlso IsNumeric(tVfdInfo.VfdComm.VfdVersion(0).sLocalVersion) AndAlso Convert.ToDouble(tVfdInfo.VfdComm.VfdVersion(0).sLocalVersion) >= 2.06 Then
                         FR_E800_Set = True
                     End If
 
@@ -704,7 +704,7 @@ Partial Public Class Form_Main
                     End If
                     ' Minutes is the minutes part of the elapsed TimeSpan, so this fires once a
                     ' full minute has passed since StartTime.
-                    If DateAndTime.Now.Subtract(StartTime).Minutes >= 1 Then
+                    If DateAndTime.Now.Subtract(StartTime).Minutes >= WAITTIME_BOOT_START_M Then
                         'タイムアウト
                         tVfdInfo.DeviceStatus = DeviceStatus_e.UpdateFailed
                         Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Program2).ToString("X4") & ")")

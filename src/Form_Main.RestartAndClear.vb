@@ -61,8 +61,8 @@ Partial Public Class Form_Main
 
                             .VfdComm.GetSwVersion(rc)
                             .VfdComm.GetDriveStatus(rc)
-                            .VfdComm.GetSerialNumber(1, rc)
-                            .VfdComm.GetSerialNumber(0, rc)
+                            .VfdComm.GetSerialNumber(CommandIndex_e.MODEL_COMM_SERIAL, rc)
+                            .VfdComm.GetSerialNumber(CommandIndex_e.MODEL_COMM_NO_DIFFERENT, rc)
 
                             'IPアドレス再取得
                             .VfdComm.GetEthernetStatus(0, rc)
@@ -76,11 +76,11 @@ Partial Public Class Form_Main
                     ' Minutes is only the minutes part of the span, so the check first passes once
                     ' 60 seconds have gone by. For example, 61 s gives Minutes = 1. The loop never
                     ' runs long enough for the hours part to matter.
-                    If sp.Minutes >= 1 Then
+                    If sp.Minutes >= WAITTIME_INV_START_M Then
                         .DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
                         ' ToString("X4") prints the code as four hex digits, giving a message
                         ' ending in "(#8A01)".
-                        InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") + "(#" & Convert.ToUInt16(&H8A01).ToString("X4") & ")")
+                        InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All", "") + "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Inv_Rst1).ToString("X4") & ")")
                         Return ErrorCode_e.VFD_NOT_RECONNECT
                     End If
 
@@ -148,9 +148,9 @@ Partial Public Class Form_Main
                         If rc <> ErrorCode_e.WD_USBD_STATUS_SUCCESS Then Rtn = rc
 
                         If Rtn <> ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
-                            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_14E_PR", "") & "(#" & Convert.ToUInt16(&H9101).ToString("X4") & ")")
-                            ' Column 10 is turned red to mark this drive's failure in the grid.
-                            DataGridView_VFD.Rows(iIndex).Cells(10).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
+                            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_14E_PR", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Pb_Erom_Ini_Pr).ToString("X4") & ")")
+                            ' The status column is turned red to mark this drive's failure in the grid.
+                            DataGridView_VFD.Rows(iIndex).Cells(ColumnIndex_e.UpdateStatus).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
                             Return Rtn
                         End If
 
@@ -158,8 +158,8 @@ Partial Public Class Form_Main
                         ' then has one minute to report VfdMode or BootMode again.
                         rc = .VfdComm.InvResetHS()
                         If rc <> ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
-                            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_14E_RST", "") & "(#" & Convert.ToUInt16(&H9102).ToString("X4") & ")")
-                            DataGridView_VFD.Rows(iIndex).Cells(10).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
+                            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_14E_RST", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Pb_Erom_Ini_Rst).ToString("X4") & ")")
+                            DataGridView_VFD.Rows(iIndex).Cells(ColumnIndex_e.UpdateStatus).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
                             Return rc
                         End If
 
@@ -174,12 +174,12 @@ Partial Public Class Form_Main
 
                                 sp = Now - start_time
 
-                                If sp.Minutes >= 1 Then
+                                If sp.Minutes >= WAITTIME_INV_START_M Then
 
                                     sinfo.DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed
 
-                                    InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_14E_RST", "") & "(#" & Convert.ToUInt16(&H9102).ToString("X4") & ")")
-                                    DataGridView_VFD.Rows(iIndex).Cells(10).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
+                                    InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_14E_RST", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Pb_Erom_Ini_Rst).ToString("X4") & ")")
+                                    DataGridView_VFD.Rows(iIndex).Cells(ColumnIndex_e.UpdateStatus).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
                                     Return ErrorCode_e.VFD_NOT_RECONNECT
 
                                 End If
@@ -212,8 +212,8 @@ Partial Public Class Form_Main
 
                         rc = .VfdComm.ErrHisClear
                         If rc <> ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
-                            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_13E", "") & "(#" & Convert.ToUInt16(&H9000).ToString("X4") & ")")
-                            DataGridView_VFD.Rows(iIndex).Cells(10).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
+                            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_13E", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Alm_Clr).ToString("X4") & ")")
+                            DataGridView_VFD.Rows(iIndex).Cells(ColumnIndex_e.UpdateStatus).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
                             Return rc
                         End If
                         ' The flag is set before the drive answers again, so it stays True even
@@ -229,9 +229,9 @@ Partial Public Class Form_Main
                             ' The name itself is not checked.
                             rc = .VfdComm.ReadInvName(sInvName)
                             sp = Now - start_time
-                            If sp.Minutes >= 1 Then
-                                InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_13E", "") & "(#" & Convert.ToUInt16(&H9000).ToString("X4") & ")")
-                                DataGridView_VFD.Rows(iIndex).Cells(10).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
+                            If sp.Minutes >= WAITTIME_PR_ALM_CLR_M Then
+                                InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_13E", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Alm_Clr).ToString("X4") & ")")
+                                DataGridView_VFD.Rows(iIndex).Cells(ColumnIndex_e.UpdateStatus).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
                                 Return ErrorCode_e.VFD_TIMEOUT_ERR
                             End If
                         Loop While rc <> ErrorCode_e.WD_USBD_STATUS_SUCCESS
@@ -244,8 +244,8 @@ Partial Public Class Form_Main
 
                         rc = .VfdComm.PrAllClear
                         If rc <> ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
-                            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_12E", "") & "(#" & Convert.ToUInt16(&H9001).ToString("X4") & ")")
-                            DataGridView_VFD.Rows(iIndex).Cells(10).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
+                            InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_12E", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Pr_All_Clr).ToString("X4") & ")")
+                            DataGridView_VFD.Rows(iIndex).Cells(ColumnIndex_e.UpdateStatus).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
                             Return rc
                         End If
                         .PrCleared = True
@@ -257,9 +257,9 @@ Partial Public Class Form_Main
 
                             rc = .VfdComm.ReadInvName(sInvName)
                             sp = Now - start_time
-                            If sp.Minutes >= 1 Then
-                                InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_12E", "") & "(#" & Convert.ToUInt16(&H9001).ToString("X4") & ")")
-                                DataGridView_VFD.Rows(iIndex).Cells(10).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
+                            If sp.Minutes >= WAITTIME_PR_ALM_CLR_M Then
+                                InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_12E", "") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Pr_All_Clr).ToString("X4") & ")")
+                                DataGridView_VFD.Rows(iIndex).Cells(ColumnIndex_e.UpdateStatus).Style.ForeColor = Color.FromArgb(&HFF, 0, 0)
                                 Return ErrorCode_e.VFD_TIMEOUT_ERR
                             End If
                         Loop While rc <> ErrorCode_e.WD_USBD_STATUS_SUCCESS

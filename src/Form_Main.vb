@@ -381,24 +381,24 @@ Partial Public Class Form_Main
         RBtn_USB.Checked = True
         RBtn_Ethernet.Checked = False
 
-        ' These column indexes depend on the order in which the grid columns are created. Column 3
-        ' is shown for USB and column 4 is hidden.
+        ' ColumnIndex_e follows the order in which the grid columns are created. The USB location
+        ' is shown for USB and the IP address is hidden.
         With DataGridView_VFD
-            .Columns.Item(4).Visible = False
-            .Columns.Item(3).Visible = True
-            ' Columns 6 to 9 are shown only in admin mode.
+            .Columns.Item(ColumnIndex_e.IpAddress).Visible = False
+            .Columns.Item(ColumnIndex_e.UsbLocation).Visible = True
+            ' The Version1 to Version4 columns are shown only in admin mode.
             Select Case geInstallerMode
                 Case Class_VfdInfo.ApplicationMode_e.AdminMode
-                    .Columns.Item(6).Visible = True
-                    .Columns.Item(7).Visible = True
-                    .Columns.Item(8).Visible = True
-                    .Columns.Item(9).Visible = True
+                    .Columns.Item(ColumnIndex_e.Version1).Visible = True
+                    .Columns.Item(ColumnIndex_e.Version2).Visible = True
+                    .Columns.Item(ColumnIndex_e.Version3).Visible = True
+                    .Columns.Item(ColumnIndex_e.Version4).Visible = True
 
                 Case Else
-                    .Columns.Item(6).Visible = False
-                    .Columns.Item(7).Visible = False
-                    .Columns.Item(8).Visible = False
-                    .Columns.Item(9).Visible = False
+                    .Columns.Item(ColumnIndex_e.Version1).Visible = False
+                    .Columns.Item(ColumnIndex_e.Version2).Visible = False
+                    .Columns.Item(ColumnIndex_e.Version3).Visible = False
+                    .Columns.Item(ColumnIndex_e.Version4).Visible = False
 
             End Select
         End With
