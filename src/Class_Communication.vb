@@ -873,7 +873,7 @@ Public Class Class_Communication
                     End If
 
                     If (GetStringData(aucRcvData, 11, 4) <> "0000") Then
-                        .sRomNo = GetStringData(aucRcvData, &HB, &H4).ToString
+                        .sRomNo = GetStringData(aucRcvData, &HB, &H4)
                         .sRomNoSub = GetStringData(aucRcvData, 7, 1)
                         If (.sRomNoSub = "0") Then
                             .sRomNoSub = "*"
@@ -1629,11 +1629,11 @@ JudgeSendA5:
                 End Select
 
                 '----- ModelNoに設定する --------
-                .ucVfdCodeSub = CByte(0)
-                .usVfdCodeExt = CUShort(0)
-                .ucVfdAddCode1 = CByte(0)
-                .ucVfdAddCode2 = CByte(0)
-                .ucVfdVoltage = CByte(0)
+                .ucVfdCodeSub = 0
+                .usVfdCodeExt = 0
+                .ucVfdAddCode1 = 0
+                .ucVfdAddCode2 = 0
+                .ucVfdVoltage = 0
                 .sModelName = GetVfdModelName1(_VfdBasicInfo)
             ElseIf (_VfdModelNameData Is Nothing) Then
                 .sModelName = GetVfdModelName1(_VfdBasicInfo)
@@ -1767,10 +1767,10 @@ JudgeSendA5:
         ' decimal digits, then the machine code high byte first. Install ID 42 gives "0042", and
         ' ID_E800 gives 0x10, 0xE8. IDs above 9999 print five digits and only the first four are
         ' sent.
-        aucDat(0) = Asc(CStr(_usInstallID.ToString("D4")).Substring(0, 1))
-        aucDat(1) = Asc(CStr(_usInstallID.ToString("D4")).Substring(1, 1))
-        aucDat(2) = Asc(CStr(_usInstallID.ToString("D4")).Substring(2, 1))
-        aucDat(3) = Asc(CStr(_usInstallID.ToString("D4")).Substring(3, 1))
+        aucDat(0) = Asc(_usInstallID.ToString("D4").Substring(0, 1))
+        aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
+        aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
+        aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
         aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
         aucDat(5) = _usMachineCode And &HFFUI           '下位
 
@@ -1816,10 +1816,10 @@ JudgeSendA5:
         Dim aucDat(5) As Byte
 
         aucCmd(0) = &H83UI  'Sub-command code
-        aucDat(0) = Asc(CStr(_usInstallID.ToString("D4")).Substring(0, 1))
-        aucDat(1) = Asc(CStr(_usInstallID.ToString("D4")).Substring(1, 1))
-        aucDat(2) = Asc(CStr(_usInstallID.ToString("D4")).Substring(2, 1))
-        aucDat(3) = Asc(CStr(_usInstallID.ToString("D4")).Substring(3, 1))
+        aucDat(0) = Asc(_usInstallID.ToString("D4").Substring(0, 1))
+        aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
+        aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
+        aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
         aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
         aucDat(5) = _usMachineCode And &HFFUI           '下位
 
@@ -1840,10 +1840,10 @@ JudgeSendA5:
         Dim aucDat(5) As Byte
 
         aucCmd(0) = &H84UI  'Sub-command code
-        aucDat(0) = Asc(CStr(_usInstallID.ToString("D4")).Substring(0, 1))
-        aucDat(1) = Asc(CStr(_usInstallID.ToString("D4")).Substring(1, 1))
-        aucDat(2) = Asc(CStr(_usInstallID.ToString("D4")).Substring(2, 1))
-        aucDat(3) = Asc(CStr(_usInstallID.ToString("D4")).Substring(3, 1))
+        aucDat(0) = Asc(_usInstallID.ToString("D4").Substring(0, 1))
+        aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
+        aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
+        aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
         aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
         aucDat(5) = _usMachineCode And &HFFUI           '下位
 
@@ -1893,10 +1893,10 @@ JudgeSendA5:
         Dim aucDat(5) As Byte
 
         aucCmd(0) = &H90UI  'Sub-command code
-        aucDat(0) = Asc(CStr(_usInstallID.ToString("D4")).Substring(0, 1))
-        aucDat(1) = Asc(CStr(_usInstallID.ToString("D4")).Substring(1, 1))
-        aucDat(2) = Asc(CStr(_usInstallID.ToString("D4")).Substring(2, 1))
-        aucDat(3) = Asc(CStr(_usInstallID.ToString("D4")).Substring(3, 1))
+        aucDat(0) = Asc(_usInstallID.ToString("D4").Substring(0, 1))
+        aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
+        aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
+        aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
         aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
         aucDat(5) = _usMachineCode And &HFFUI           '下位
 
@@ -1920,10 +1920,10 @@ JudgeSendA5:
         Dim aucDat(10 + aWriteData.Length - 1 + 2) As Byte
 
         aucCmd(0) = &H91UI  'Sub-command code
-        aucDat(0) = Asc(CStr(_usInstallID.ToString("D4")).Substring(0, 1))
-        aucDat(1) = Asc(CStr(_usInstallID.ToString("D4")).Substring(1, 1))
-        aucDat(2) = Asc(CStr(_usInstallID.ToString("D4")).Substring(2, 1))
-        aucDat(3) = Asc(CStr(_usInstallID.ToString("D4")).Substring(3, 1))
+        aucDat(0) = Asc(_usInstallID.ToString("D4").Substring(0, 1))
+        aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
+        aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
+        aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
         aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
         aucDat(5) = _usMachineCode And &HFFUI           '下位
         aucDat(6) = (ulAddr And &HFF000000UI) >> 24
@@ -1953,10 +1953,10 @@ JudgeSendA5:
         Dim aucDat(10 + aVerifyData.Length - 1 + 2) As Byte
 
         aucCmd(0) = &H94UI  'Sub-command code
-        aucDat(0) = Asc(CStr(_usInstallID.ToString("D4")).Substring(0, 1))
-        aucDat(1) = Asc(CStr(_usInstallID.ToString("D4")).Substring(1, 1))
-        aucDat(2) = Asc(CStr(_usInstallID.ToString("D4")).Substring(2, 1))
-        aucDat(3) = Asc(CStr(_usInstallID.ToString("D4")).Substring(3, 1))
+        aucDat(0) = Asc(_usInstallID.ToString("D4").Substring(0, 1))
+        aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
+        aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
+        aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
         aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
         aucDat(5) = _usMachineCode And &HFFUI           '下位
         aucDat(6) = (ulAddr And &HFF000000UI) >> 24
@@ -1985,10 +1985,10 @@ JudgeSendA5:
         Dim aucDat(14 + aWriteData.Length - 1 + 2) As Byte
 
         aucCmd(0) = &H95UI  'Sub-command code
-        aucDat(0) = Asc(CStr(_usInstallID.ToString("D4")).Substring(0, 1))
-        aucDat(1) = Asc(CStr(_usInstallID.ToString("D4")).Substring(1, 1))
-        aucDat(2) = Asc(CStr(_usInstallID.ToString("D4")).Substring(2, 1))
-        aucDat(3) = Asc(CStr(_usInstallID.ToString("D4")).Substring(3, 1))
+        aucDat(0) = Asc(_usInstallID.ToString("D4").Substring(0, 1))
+        aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
+        aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
+        aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
         aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
         aucDat(5) = _usMachineCode And &HFFUI           '下位
         aucDat(6) = (ulAddr And &HFF000000UI) >> 24
@@ -2019,10 +2019,10 @@ JudgeSendA5:
         Dim aucDat(5) As Byte
 
         aucCmd(0) = &H93UI  'Sub-command code
-        aucDat(0) = Asc(CStr(_usInstallID.ToString("D4")).Substring(0, 1))
-        aucDat(1) = Asc(CStr(_usInstallID.ToString("D4")).Substring(1, 1))
-        aucDat(2) = Asc(CStr(_usInstallID.ToString("D4")).Substring(2, 1))
-        aucDat(3) = Asc(CStr(_usInstallID.ToString("D4")).Substring(3, 1))
+        aucDat(0) = Asc(_usInstallID.ToString("D4").Substring(0, 1))
+        aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
+        aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
+        aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
         aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
         aucDat(5) = _usMachineCode And &HFFUI           '下位
 

@@ -270,8 +270,7 @@ Public Class Class_Decrypt
                     If usDataSize = 0 Then
                         .stVersion.sRomNoSub = "*"
                     Else
-                        .stVersion.sRomNoSub = Chr(CType(65 + usDataSize - 1,
-                                                         Integer))
+                        .stVersion.sRomNoSub = Chr(65 + usDataSize - 1)
                     End If
                     .stVersion.sLocalVersion = (GetData16(.stData.aucFWInfo, _
                                                 ulInfoPos) / 100.0).ToString("F2")

@@ -27,7 +27,7 @@ Public Class Class_S_Record
         If Not CBool(sSRecord.Length Mod 2) Then    'Odd length string isn't to calculate by 2 character
             ucSum = 0           'Reset SRecordSum
             Do While uiIndex < sSRecord.Length   'Calculate with hex, 2 character at a step
-                ucSum = (ucSum + CByte(Convert.ToByte(sSRecord.Substring(uiIndex, 2), 16))) And 255
+                ucSum = (ucSum + Convert.ToByte(sSRecord.Substring(uiIndex, 2), 16)) And 255
                 uiIndex += 2     '2 character every time
             Loop
 

@@ -124,14 +124,14 @@ Partial Public Class Form_Main
                                             ' ID_D800, and Area3 on every other machine.
                                             If _lstVfdInfo(i).VfdComm.MachineCode = Class_Communication.VfdMachineCode.ID_E800 Then
                                                 If .eArea = Class_VfdInfo.InstallArea_e.Area17 Or .eArea = Class_VfdInfo.InstallArea_e.Area18 Or .eArea = Class_VfdInfo.InstallArea_e.Area19 Then
-                                                    ulVfdVersion = CType(_lstVfdInfo(i).VfdComm.BootVersion(CByte(.ucDisplayArea - 1)), UInteger)
+                                                    ulVfdVersion = _lstVfdInfo(i).VfdComm.BootVersion(CByte(.ucDisplayArea - 1))
                                                 End If
                                             ElseIf _lstVfdInfo(i).VfdComm.MachineCode = Class_Communication.VfdMachineCode.ID_D800 Then
                                                 If .eArea = Class_VfdInfo.InstallArea_e.Area17 Or .eArea = Class_VfdInfo.InstallArea_e.Area18 Then
-                                                    ulVfdVersion = CType(_lstVfdInfo(i).VfdComm.BootVersion(CByte(.ucDisplayArea - 1)), UInteger)
+                                                    ulVfdVersion = _lstVfdInfo(i).VfdComm.BootVersion(CByte(.ucDisplayArea - 1))
                                                 End If
                                             ElseIf .eArea = Class_VfdInfo.InstallArea_e.Area3 Then
-                                                ulVfdVersion = CType(_lstVfdInfo(i).VfdComm.BootVersion(CByte(.ucDisplayArea - 1)), UInteger)
+                                                ulVfdVersion = _lstVfdInfo(i).VfdComm.BootVersion(CByte(.ucDisplayArea - 1))
                                             End If
                                             ' A file version of 0 never marks the device as older.
                                             If ulFileVersion > 0 And ulFileVersion > ulVfdVersion Then

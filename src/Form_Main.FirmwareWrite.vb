@@ -119,7 +119,7 @@ Partial Public Class Form_Main
 
         ' Areas are installed in ascending order from Area1 up to 255. Values with no entries are
         ' skipped, and the first failing area stops all later areas.
-        For eArea As Class_VfdInfo.InstallArea_e = Class_VfdInfo.InstallArea_e.Area1 To CType(255, Class_VfdInfo.InstallArea_e)
+        For eArea As Class_VfdInfo.InstallArea_e = Class_VfdInfo.InstallArea_e.Area1 To Class_VfdInfo.InstallArea_e.Area255
             ' search area
             ucIdx = Nothing
 
@@ -148,7 +148,7 @@ Partial Public Class Form_Main
 func_exit:
         tVfdInfo = Nothing
 
-        SleepDoEvents(500% + 0%)
+        SleepDoEvents(500)
 
         Return Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS
 
@@ -519,7 +519,7 @@ func_exit:
 
         tVfdInfo = Nothing
 
-        SleepDoEvents(500% + 0%)
+        SleepDoEvents(500)
 
         Return Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS
 
@@ -555,7 +555,7 @@ func_exit:
             SleepDoEvents(_tEthernetAdapter.ResetWaitTime * 1000 + 2000)
         Else
             eReturnValue = tVfdInfo.VfdComm.BootReset(0)
-            SleepDoEvents(2000% + 0%)
+            SleepDoEvents(2000)
         End If
 
         If eReturnValue <> Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS Then
@@ -567,7 +567,7 @@ func_exit:
 func_exit:
         tVfdInfo = Nothing
 
-        SleepDoEvents(500% + 0%)
+        SleepDoEvents(500)
 
         Return Class_Communication.ErrorCode_e.WD_USBD_STATUS_SUCCESS
     End Function

@@ -57,9 +57,8 @@ Partial Public Class Form_Main
             ' TgtAndFileInfo.
             Dim bTgtAndFileInfo As Boolean = False
             For i As Integer = 1 To _lstVfdInfo.Count
-                Dim iIndex As Integer = i - 1
                 With _lstVfdInfo(i - 1)
-                    If _lstVfdInfo(iIndex).VfdComm.TgtAndFileInfo <> 0 And .CheckBox Then
+                    If .VfdComm.TgtAndFileInfo <> 0 And .CheckBox Then
                         bTgtAndFileInfo = True
                     End If
                 End With

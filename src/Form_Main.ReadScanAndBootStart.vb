@@ -41,7 +41,7 @@ Partial Public Class Form_Main
     'ファームウェアファイル読み込みボタン押下
     '----------------------------------------------------------------------
     Private Sub Btn_ReadVfdFile_Click(sender As Object, e As EventArgs) Handles Button_ReadVfdFile.Click
-        Dim aucFileData As Byte() = {}
+        Dim aucFileData As Byte()
         Dim tVfdCrypt As New Class_Decrypt
         Dim uiRet As AppErrorCode_e
 
@@ -56,7 +56,7 @@ Partial Public Class Form_Main
         End If
 
         '暗号化されたファームウェアファイルを読み込み
-        aucFileData = (New IO.MemoryStream(System.IO.File.ReadAllBytes(TBox_Firmware.Text))).ToArray
+        aucFileData = File.ReadAllBytes(TBox_Firmware.Text)
 
         '無関係のコンポーネントを無効　start
         TBox_Firmware.Select()
@@ -522,7 +522,7 @@ Partial Public Class Form_Main
                     '状態終了モードに移行に失敗
                     tVfdInfo.DeviceStatus = DeviceStatus_e.UpdateFailed
                     '"アップデートに失敗しました"
-                    Call InstallProgress(iIndex, "" & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Program0).ToString("X4") & ")")
+                    Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Program0).ToString("X4") & ")")
 
                     Return eRet
                 End If
@@ -565,7 +565,7 @@ Partial Public Class Form_Main
                         '状態終了モードに移行に失敗
                         tVfdInfo.DeviceStatus = DeviceStatus_e.UpdateFailed
                         '"アップデートに失敗しました"
-                        Call InstallProgress(iIndex, "" & GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Program0).ToString("X4") & ")")
+                        Call InstallProgress(iIndex, GetIniValue(gastLanguageData.astUpdateStatusMessage, "UpdateStatus_All") & "(#" & Convert.ToUInt16(Class_VfdInfo.AppErrorCode_e.Error_Boot_Program0).ToString("X4") & ")")
 
                         Return eRet
                     End If

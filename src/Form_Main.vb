@@ -35,15 +35,11 @@ Partial Public Class Form_Main
     ''' title bar shows which mode is active.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
-        Const SHIFT_CtRL_ALT_CURSOR As Boolean = True
-
         Select Case m.Msg
             Case (&HA6S)
                 If (Control.ModifierKeys = (Keys.Shift Or Keys.Control Or Keys.Alt)) Then   ' shift + CTRL + ALT
-                    ' SHIFT_CtRL_ALT_CURSOR is True, so the first case turns the mode off and the
-                    ' second turns it on.
                     Select Case _bForceProgramMode
-                        Case SHIFT_CtRL_ALT_CURSOR
+                        Case True
                             _bForceProgramMode = False
                             Text = _sApplicationName
                         Case False
@@ -119,7 +115,7 @@ Partial Public Class Form_Main
                 cSplashScreen.Hide()
             End Using
         Else
-            cRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "SplashScreen", CUInt(Convert.ToUInt32(True)))
+            cRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "SplashScreen", Convert.ToUInt32(True))
         End If
 
         ' Settings are loaded before the log and firmware paths are checked below, so those checks
@@ -344,7 +340,7 @@ Partial Public Class Form_Main
                 ccRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "LanguageFileName", .LanguageFileName)
                 ' The splash flag is cleared so the restart that follows does not show the splash
                 ' again.
-                ccRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "SplashScreen", CUInt(Convert.ToUInt32(False)))
+                ccRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "SplashScreen", Convert.ToUInt32(False))
                 ' Settings are saved before Application.Restart so the new instance starts with
                 ' the current values.
                 SaveRegistrySettings()
