@@ -383,7 +383,7 @@ Public Class Class_Communication
     '--- Boot Mode and Comminucations ---
     Private _eCommType As VfdCommType_e                                     'Communication type
     Private _usInstallID As UInt16                                          'Installation ID
-    Private _usMachineCode As VfdMachineCode                                'Machine code
+    Private _eMachineCode As VfdMachineCode                                'Machine code
     Private _VfdBasicInfo As VfdBasicInfo_t
     Private _sSerialNo(1) As String
     Private _ucStationNo As Byte                                            'VFD station No.
@@ -427,7 +427,7 @@ Public Class Class_Communication
 
     Public ReadOnly Property MachineCode() As VfdMachineCode
         Get
-            Return _usMachineCode
+            Return _eMachineCode
         End Get
     End Property
     Public ReadOnly Property ModelCode1 As UInt32
@@ -472,7 +472,7 @@ Public Class Class_Communication
             Return _sSerialNo(ucIdx)
         End Get
     End Property
-    Public Property StaionNo() As Byte
+    Public Property StationNo() As Byte
         Get
             Return _ucStationNo
         End Get
@@ -570,7 +570,7 @@ Public Class Class_Communication
         '--- Boot Mode and Comminucations ---
         _eCommType = VfdCommType_e.COMM_TYPE_NONE
         _usInstallID = INSTALL_ID_STD
-        _usMachineCode = CType(0, VfdMachineCode)
+        _eMachineCode = CType(0, VfdMachineCode)
         With _VfdBasicInfo
             .ulVfdCode = 0
             .usVfdCodeExt = 0
@@ -764,13 +764,13 @@ Public Class Class_Communication
             ' come first.
             Select Case (_VfdBasicInfo.ulVfdCode And Class_VfdInfo.MODEL_MASK)
                 Case Class_VfdInfo.MODEL_A800
-                    _usMachineCode = VfdMachineCode.ID_A800
+                    _eMachineCode = VfdMachineCode.ID_A800
                 Case Class_VfdInfo.MODEL_F800
-                    _usMachineCode = VfdMachineCode.ID_F800
+                    _eMachineCode = VfdMachineCode.ID_F800
                 Case Class_VfdInfo.MODEL_E800
-                    _usMachineCode = VfdMachineCode.ID_E800
+                    _eMachineCode = VfdMachineCode.ID_E800
                 Case Class_VfdInfo.MODEL_D800
-                    _usMachineCode = VfdMachineCode.ID_D800
+                    _eMachineCode = VfdMachineCode.ID_D800
             End Select
             ' Without a model table the name is built from the codes alone.
             If (_VfdModelNameData Is Nothing) Then
@@ -897,7 +897,7 @@ Public Class Class_Communication
 
         ' lStatus is overwritten here, so on ID_E800 the returned status is that of this read,
         ' even when the base read above failed.
-        If (_usMachineCode = VfdMachineCode.ID_E800) Then
+        If (_eMachineCode = VfdMachineCode.ID_E800) Then
             'Send Read UserSoftwareVersion Command
             aucCmd = Encoding.UTF8.GetBytes(VFD_RD_BASIC_INFO_CMD)
             aucDat = Encoding.UTF8.GetBytes(VFD_RD_BASIC_INFO_DAT3)
@@ -948,7 +948,7 @@ Public Class Class_Communication
 
 
         '--- FR-A800/F800/E800/D800 Sereis Check --- 
-        If (_usMachineCode = VfdMachineCode.ID_E800) Or (_usMachineCode = VfdMachineCode.ID_D800) Then
+        If (_eMachineCode = VfdMachineCode.ID_E800) Or (_eMachineCode = VfdMachineCode.ID_D800) Then
 
             '--- Check & Get Special Version ---
             aucCmd = Encoding.UTF8.GetBytes(VFD_RD_BASIC_INFO_CMD)
@@ -1027,7 +1027,7 @@ Public Class Class_Communication
         End If
         ' On ID_E800 and ID_D800, index 0 returns success without sending, and the stored slot is
         ' not touched.
-        If usIdx = 0 AndAlso ((_usMachineCode = VfdMachineCode.ID_E800) Or (_usMachineCode = VfdMachineCode.ID_D800)) Then
+        If usIdx = 0 AndAlso ((_eMachineCode = VfdMachineCode.ID_E800) Or (_eMachineCode = VfdMachineCode.ID_D800)) Then
             GetSerialNumber = ErrorCode_e.WD_USBD_STATUS_SUCCESS
             Exit Function
         End If
@@ -1073,7 +1073,7 @@ Public Class Class_Communication
             Exit Function
         End If
         ' Drives other than ID_E800 and ID_D800 return the incoming status without sending.
-        If (_usMachineCode <> VfdMachineCode.ID_E800) And (_usMachineCode <> VfdMachineCode.ID_D800) Then
+        If (_eMachineCode <> VfdMachineCode.ID_E800) And (_eMachineCode <> VfdMachineCode.ID_D800) Then
             GetEthernetStatus = lStatus
             Exit Function
         End If
@@ -1433,9 +1433,9 @@ Public Class Class_Communication
         End If
         ' ID_A800, ID_F800 and ID_B2B skip this step and return the incoming status. All other
         ' codes, including 0, send it.
-        If (_usMachineCode = VfdMachineCode.ID_A800) Or
-           (_usMachineCode = VfdMachineCode.ID_F800) Or
-           (_usMachineCode = VfdMachineCode.ID_B2B) Then
+        If (_eMachineCode = VfdMachineCode.ID_A800) Or
+           (_eMachineCode = VfdMachineCode.ID_F800) Or
+           (_eMachineCode = VfdMachineCode.ID_B2B) Then
             Return lStatus
         End If
 
@@ -1482,9 +1482,9 @@ Public Class Class_Communication
         End If
 
         '--- Get Acknowlege Data for Ver.0 ---
-        _usMachineCode = ((CInt(aucRcvData(14)) << 8) Or aucRcvData(15))
-        If (_usMachineCode = &HFFFF) Or (_usMachineCode = 0) Then
-            _usMachineCode = ((CInt(aucRcvData(10)) << 8) Or aucRcvData(11))
+        _eMachineCode = ((CInt(aucRcvData(14)) << 8) Or aucRcvData(15))
+        If (_eMachineCode = &HFFFF) Or (_eMachineCode = 0) Then
+            _eMachineCode = ((CInt(aucRcvData(10)) << 8) Or aucRcvData(11))
             _BootVersion(BOOT_VERSION_1) = ((CInt(aucRcvData(12)) << 8) Or aucRcvData(13))
 
         Else
@@ -1531,7 +1531,7 @@ Public Class Class_Communication
                 End With
             Next
             ' On ID_E800, VERSION4 is kept only when VERSION3 was found.
-            If (_usMachineCode = VfdMachineCode.ID_E800 AndAlso _VfdVersion(SwVersion_e.VERSION3).sRomNo = "") Then
+            If (_eMachineCode = VfdMachineCode.ID_E800 AndAlso _VfdVersion(SwVersion_e.VERSION3).sRomNo = "") Then
                 _VfdVersion(SwVersion_e.VERSION4).sRomNo = ""
                 _VfdVersion(SwVersion_e.VERSION4).sRomNoSub = ""
                 _VfdVersion(SwVersion_e.VERSION4).sLocalVersion = ""
@@ -1558,7 +1558,7 @@ Public Class Class_Communication
         ' Boot version 1 gates the read: ID_A800 and ID_F800 need at least 0x15, ID_E800 at least
         ' 0x69, and every other machine code always sends. Below the gate nothing is sent and the
         ' defaults come from BootSetBasicInfo.
-        Select Case _usMachineCode
+        Select Case _eMachineCode
 
 
             Case VfdMachineCode.ID_A800
@@ -1616,7 +1616,7 @@ JudgeSendA5:
             If (.ulVfdCode = &HFFFFFFFFUL) Then
                 'case of not write in eeprom
 
-                Select Case _usMachineCode
+                Select Case _eMachineCode
 
                     Case VfdMachineCode.ID_A800
                         .ulVfdCode = Class_VfdInfo.MODEL_A800
@@ -1653,7 +1653,7 @@ JudgeSendA5:
 
         ' Machine codes not listed here, such as ID_B2B or 0, leave the code at 0 and the name
         ' unchanged.
-        Select Case _usMachineCode
+        Select Case _eMachineCode
             Case VfdMachineCode.ID_A800
                 If (_BootVersion(BOOT_VERSION_1) < &H15) Then
                     ' Below boot version 0x15, ID_A800 and ID_F800 get the same code with top
@@ -1703,7 +1703,7 @@ JudgeSendA5:
             Return lStatus
         End If
 
-        Select Case _usMachineCode
+        Select Case _eMachineCode
             Case VfdMachineCode.ID_A800
                 If _BootVersion(BOOT_VERSION_1) >= &H15 Then GoTo JudgeSendA5
 
@@ -1771,8 +1771,8 @@ JudgeSendA5:
         aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
         aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
         aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
-        aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
-        aucDat(5) = _usMachineCode And &HFFUI           '下位
+        aucDat(4) = (_eMachineCode And &HFF00) >> 8    '上位
+        aucDat(5) = _eMachineCode And &HFFUI           '下位
 
         Call CreateSendData(AppType_e.APP_TYPE_UPDATE, _ucStationNo, aucCmd, aucDat, aucSndData, ulSndDataSize)
         ulRcvDataSize = 1
@@ -1820,8 +1820,8 @@ JudgeSendA5:
         aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
         aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
         aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
-        aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
-        aucDat(5) = _usMachineCode And &HFFUI           '下位
+        aucDat(4) = (_eMachineCode And &HFF00) >> 8    '上位
+        aucDat(5) = _eMachineCode And &HFFUI           '下位
 
         Call CreateSendData(AppType_e.APP_TYPE_UPDATE, _ucStationNo, aucCmd, aucDat, aucSndData, ulSndDataSize)
         ulRcvDataSize = 1
@@ -1844,8 +1844,8 @@ JudgeSendA5:
         aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
         aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
         aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
-        aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
-        aucDat(5) = _usMachineCode And &HFFUI           '下位
+        aucDat(4) = (_eMachineCode And &HFF00) >> 8    '上位
+        aucDat(5) = _eMachineCode And &HFFUI           '下位
 
         Call CreateSendData(AppType_e.APP_TYPE_UPDATE, _ucStationNo, aucCmd, aucDat, aucSndData, ulSndDataSize)
         ulRcvDataSize = 1
@@ -1897,8 +1897,8 @@ JudgeSendA5:
         aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
         aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
         aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
-        aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
-        aucDat(5) = _usMachineCode And &HFFUI           '下位
+        aucDat(4) = (_eMachineCode And &HFF00) >> 8    '上位
+        aucDat(5) = _eMachineCode And &HFFUI           '下位
 
         Call CreateSendData(AppType_e.APP_TYPE_UPDATE, _ucStationNo, aucCmd, aucDat, aucSndData, ulSndDataSize)
         ulRcvDataSize = 1
@@ -1924,8 +1924,8 @@ JudgeSendA5:
         aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
         aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
         aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
-        aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
-        aucDat(5) = _usMachineCode And &HFFUI           '下位
+        aucDat(4) = (_eMachineCode And &HFF00) >> 8    '上位
+        aucDat(5) = _eMachineCode And &HFFUI           '下位
         aucDat(6) = (ulAddr And &HFF000000UI) >> 24
         aucDat(7) = (ulAddr And &HFF0000UI) >> 16
         aucDat(8) = (ulAddr And &HFF00UI) >> 8
@@ -1957,8 +1957,8 @@ JudgeSendA5:
         aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
         aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
         aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
-        aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
-        aucDat(5) = _usMachineCode And &HFFUI           '下位
+        aucDat(4) = (_eMachineCode And &HFF00) >> 8    '上位
+        aucDat(5) = _eMachineCode And &HFFUI           '下位
         aucDat(6) = (ulAddr And &HFF000000UI) >> 24
         aucDat(7) = (ulAddr And &HFF0000UI) >> 16
         aucDat(8) = (ulAddr And &HFF00UI) >> 8
@@ -1989,8 +1989,8 @@ JudgeSendA5:
         aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
         aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
         aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
-        aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
-        aucDat(5) = _usMachineCode And &HFFUI           '下位
+        aucDat(4) = (_eMachineCode And &HFF00) >> 8    '上位
+        aucDat(5) = _eMachineCode And &HFFUI           '下位
         aucDat(6) = (ulAddr And &HFF000000UI) >> 24
         aucDat(7) = (ulAddr And &HFF0000UI) >> 16
         aucDat(8) = (ulAddr And &HFF00UI) >> 8
@@ -2023,8 +2023,8 @@ JudgeSendA5:
         aucDat(1) = Asc(_usInstallID.ToString("D4").Substring(1, 1))
         aucDat(2) = Asc(_usInstallID.ToString("D4").Substring(2, 1))
         aucDat(3) = Asc(_usInstallID.ToString("D4").Substring(3, 1))
-        aucDat(4) = (_usMachineCode And &HFF00) >> 8    '上位
-        aucDat(5) = _usMachineCode And &HFFUI           '下位
+        aucDat(4) = (_eMachineCode And &HFF00) >> 8    '上位
+        aucDat(5) = _eMachineCode And &HFFUI           '下位
 
         Call CreateSendData(AppType_e.APP_TYPE_UPDATE, _ucStationNo, aucCmd, aucDat, aucSndData, ulSndDataSize)
         ulRcvDataSize = 1

@@ -280,16 +280,12 @@ Public Class Class_Decrypt
 
                     .stMotorola.ucDataFormat = CType(usDataSize >> 8,
                                                           Byte)
-                    .stMotorola.ucRecordLength = CType(usDataSize And
-                                                           &HFFUS,
-                                                          Byte)
-                    .stMotorola.ucS0RecordLength = _
-                        CType(GetData16(.stData.aucFWInfo, ulInfoPos) >> 8,
-                          Byte)
-                    ReDim .stMotorola.aucS0Data(0 To .stMotorola.ucS0RecordLength - 1)
+                    .stMotorola.usRecordLength = usDataSize And &HFFUS
+                    .stMotorola.usS0RecordLength = GetData16(.stData.aucFWInfo, ulInfoPos) >> 8
+                    ReDim .stMotorola.aucS0Data(0 To .stMotorola.usS0RecordLength - 1)
                     GetDataAny(.stData.aucFWInfo, ulInfoPos,
                                .stMotorola.aucS0Data, 0,
-                               .stMotorola.ucS0RecordLength)
+                               .stMotorola.usS0RecordLength)
                 End With
 
             Next i
@@ -328,17 +324,17 @@ Public Class Class_Decrypt
                 'hash check
                 Dim SHA256 As System.Security.Cryptography.SHA256 =
                New System.Security.Cryptography.SHA256Managed()
-                Dim sha25Val() As Byte
-                sha25Val = SHA256.ComputeHash(tmpData,
+                Dim sha256Val() As Byte
+                sha256Val = SHA256.ComputeHash(tmpData,
                                        0,
                             tmpData.Length -
                             .aucSignature.Length)
 
 
-                If CmpArrayData(sha25Val,
+                If CmpArrayData(sha256Val,
                                     .aucSignature,
-                                    sha25Val.Length) = False Then
-                    Return Class_VfdInfo.AppErrorCode_e.Error_Decrypt_Signature_Not_Mutch
+                                    sha256Val.Length) = False Then
+                    Return Class_VfdInfo.AppErrorCode_e.Error_Decrypt_Signature_Not_Match
                 End If
 
             End With
@@ -374,7 +370,7 @@ Public Class Class_Decrypt
             Return Class_VfdInfo.AppErrorCode_e.Success
 
         Catch ex As Exception
-            Return Class_VfdInfo.AppErrorCode_e.Error_Read_Fiermware
+            Return Class_VfdInfo.AppErrorCode_e.Error_Read_Firmware
         End Try
 
     End Function

@@ -35,11 +35,11 @@ Public Class Class_S_Record
         End If
     End Function
 
-    Private Function CheckSRecordSum(sSRecod As String) As Boolean
-        If CBool(sSRecod.Length Mod 2) Then
+    Private Function CheckSRecordSum(sSRecord As String) As Boolean
+        If CBool(sSRecord.Length Mod 2) Then
             CheckSRecordSum = False
         Else
-            If sSRecod.Substring(sSRecod.Length - 2, 2) = MakeSRecordSum(sSRecod.Substring(0, sSRecod.Length - 2)) Then
+            If sSRecord.Substring(sSRecord.Length - 2, 2) = MakeSRecordSum(sSRecord.Substring(0, sSRecord.Length - 2)) Then
                 CheckSRecordSum = True
             Else
                 CheckSRecordSum = False
@@ -47,37 +47,37 @@ Public Class Class_S_Record
         End If
     End Function
 
-    Private Function CheckSRecord(ByRef sSRecod As String, ByRef sSCode As String, ByRef ucLength As UShort, ByRef ulAddr As UInteger, ByRef sData As String) As Boolean
+    Private Function CheckSRecord(ByRef sSRecord As String, ByRef sSCode As String, ByRef usLength As UShort, ByRef ulAddr As UInteger, ByRef sData As String) As Boolean
         Dim bResult As Boolean
 
         bResult = False
         ' Lines shorter than six characters, blank lines included, are rejected, and an unknown
-        ' type makes the whole read fail. For S0 to S3, ucLength is the count byte doubled, i.e.
+        ' type makes the whole read fail. For S0 to S3, usLength is the count byte doubled, i.e.
         ' the hex characters after the count field. sData is the text between address and
         ' checksum. The count is not compared with the line's actual length.
-        If sSRecod.Length >= 6 Then
-            sSCode = sSRecod.Substring(0, 2)
+        If sSRecord.Length >= 6 Then
+            sSCode = sSRecord.Substring(0, 2)
             Select Case sSCode
                 Case "S1"
-                    ucLength = CUShort(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
-                    If ucLength >= 8 Then
+                    usLength = CUShort(Convert.ToByte(sSRecord.Substring(2, 2), 16) * 2)
+                    If usLength >= 8 Then
                         bResult = True
-                        ulAddr = Convert.ToUInt32(sSRecod.Substring(4, 4), 16)
-                        sData = sSRecod.Substring(8, sSRecod.Length - 10)
+                        ulAddr = Convert.ToUInt32(sSRecord.Substring(4, 4), 16)
+                        sData = sSRecord.Substring(8, sSRecord.Length - 10)
                     End If
                 Case "S2"
-                    ucLength = CUShort(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
-                    If ucLength >= 10 Then
+                    usLength = CUShort(Convert.ToByte(sSRecord.Substring(2, 2), 16) * 2)
+                    If usLength >= 10 Then
                         bResult = True
-                        ulAddr = Convert.ToUInt32(sSRecod.Substring(4, 6), 16)
-                        sData = sSRecod.Substring(10, sSRecod.Length - 12)
+                        ulAddr = Convert.ToUInt32(sSRecord.Substring(4, 6), 16)
+                        sData = sSRecord.Substring(10, sSRecord.Length - 12)
                     End If
                 Case "S3"
-                    ucLength = CUShort(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
-                    If ucLength >= 12 Then
+                    usLength = CUShort(Convert.ToByte(sSRecord.Substring(2, 2), 16) * 2)
+                    If usLength >= 12 Then
                         bResult = True
-                        ulAddr = Convert.ToUInt32(sSRecod.Substring(4, 8), 16)
-                        sData = sSRecod.Substring(12, sSRecod.Length - 14)
+                        ulAddr = Convert.ToUInt32(sSRecord.Substring(4, 8), 16)
+                        sData = sSRecord.Substring(12, sSRecord.Length - 14)
                     End If
                 ' Accepted without parsing, so the ByRef outputs keep the previous record's
                 ' values.
@@ -85,15 +85,15 @@ Public Class Class_S_Record
                     bResult = True
                 Case "S0"
                     bResult = True
-                    ucLength = CUShort(Convert.ToByte(sSRecod.Substring(2, 2), 16) * 2)
-                    ulAddr = Convert.ToUInt32(sSRecod.Substring(4, 4), 16)
-                    sData = sSRecod.Substring(8, sSRecod.Length - 10)
+                    usLength = CUShort(Convert.ToByte(sSRecord.Substring(2, 2), 16) * 2)
+                    ulAddr = Convert.ToUInt32(sSRecord.Substring(4, 4), 16)
+                    sData = sSRecord.Substring(8, sSRecord.Length - 10)
             End Select
         End If
 
         If Not bResult Then             'Doesn't suit
             CheckSRecord = False
-        ElseIf Not CheckSRecordSum(sSRecod) Then       'Wrong Sum
+        ElseIf Not CheckSRecordSum(sSRecord) Then       'Wrong Sum
             CheckSRecord = False
         Else
             CheckSRecord = True
@@ -141,7 +141,7 @@ Public Class Class_S_Record
 
     Public Function ReadSRecord(ByRef stFirmware As Class_VfdInfo.Firmware_t, ByRef cMemStream As IO.MemoryStream) As FlashErrCode
         Dim sReadLine As String
-        Dim ucLength As UShort = 0
+        Dim usLength As UShort = 0
         Dim uiIndex As Integer
         Dim ulAddr As UInteger
         Dim sSCode As String = ""
@@ -167,10 +167,10 @@ Public Class Class_S_Record
             Do Until cReader.Peek() < 0
                 'Divide fileData to lines
                 sReadLine = cReader.ReadLine()
-                If CheckSRecord(sReadLine, sSCode, ucLength, ulAddr, sData) Then
+                If CheckSRecord(sReadLine, sSCode, usLength, ulAddr, sData) Then
                     Select Case sSCode
                         Case "S0"                   'Filename
-                            stFirmware.stMotorola.ucS0RecordLength = ucLength
+                            stFirmware.stMotorola.usS0RecordLength = usLength
                             ' aucS0Data holds the hex text itself as bytes, not decoded bytes,
                             ' and WriteSRecord writes it back as text.
                             stFirmware.stMotorola.aucS0Data = System.Text.Encoding.UTF8.GetBytes(sData)
@@ -181,8 +181,8 @@ Public Class Class_S_Record
                             If stFirmware.stMotorola.ucDataFormat = 0 Then
                                 stFirmware.stMotorola.ucDataFormat = CByte(sSCode.Substring(1, 1))
                             End If
-                            If stFirmware.stMotorola.ucRecordLength = 0 Then
-                                stFirmware.stMotorola.ucRecordLength = ucLength
+                            If stFirmware.stMotorola.usRecordLength = 0 Then
+                                stFirmware.stMotorola.usRecordLength = usLength
                             End If
                             If sData.Length <> 0 Then                 'The line has data
                                 ' Only records lying wholly inside ulTopAddr..ulEndAddr are
@@ -219,7 +219,7 @@ Public Class Class_S_Record
 
     Public Function WriteSRecord(sFileFullPath As String, ByRef stFirmware As Class_VfdInfo.Firmware_t) As Boolean
         Dim cWriter As IO.StreamWriter
-        Dim ucAddrType As Class_VfdInfo.MotorolaFormat_e
+        Dim eAddrType As Class_VfdInfo.MotorolaFormat_e
         Dim sAddrType, sOrigin, sS9Record As String
         Dim ulDat As ULong
         Dim iIndex As Integer
@@ -241,8 +241,8 @@ Public Class Class_S_Record
         ' The default format is chosen from one past the last buffer address: up to 0xFFFF gives
         ' S1, up to 0xFFFFFF gives S2, otherwise S3.
         If stFirmware.stMotorola.ucDataFormat = 0 Then  'Default setting, need to select format and record length
-            stFirmware.stMotorola.ucRecordLength = &H20
-            stFirmware.stMotorola.ucS0RecordLength = 6
+            stFirmware.stMotorola.usRecordLength = &H20
+            stFirmware.stMotorola.usS0RecordLength = 6
             Select Case (stFirmware.ulTopAddr + stFirmware.stData.aucPlainFirmware.Length)
                 Case Is <= &HFFFF&
                     stFirmware.stMotorola.ucDataFormat = 1
@@ -253,29 +253,29 @@ Public Class Class_S_Record
             End Select
         End If
         ' Each format gets its termination record (S9, S8 or S7) with a zero start address. The
-        ' numeric value of ucAddrType is used below as the address width in hex digits.
+        ' numeric value of eAddrType is used below as the address width in hex digits.
         Select Case (stFirmware.stMotorola.ucDataFormat)
             Case 1
-                ucAddrType = Class_VfdInfo.MotorolaFormat_e.TypeS1
+                eAddrType = Class_VfdInfo.MotorolaFormat_e.TypeS1
                 sAddrType = "S1"
                 sS9Record = "S9030000"
             Case 2
-                ucAddrType = Class_VfdInfo.MotorolaFormat_e.TypeS2
+                eAddrType = Class_VfdInfo.MotorolaFormat_e.TypeS2
                 sAddrType = "S2"
                 sS9Record = "S804000000"
             Case 3
-                ucAddrType = Class_VfdInfo.MotorolaFormat_e.TypeS3
+                eAddrType = Class_VfdInfo.MotorolaFormat_e.TypeS3
                 sAddrType = "S3"
                 sS9Record = "S70500000000"
             Case Else
-                ucAddrType = Class_VfdInfo.MotorolaFormat_e.TypeS3
+                eAddrType = Class_VfdInfo.MotorolaFormat_e.TypeS3
                 sAddrType = "S3"
                 sS9Record = "S70500000000"
         End Select
 
-        ' The count byte comes from ucS0RecordLength, not from the data length, so the two must be
+        ' The count byte comes from usS0RecordLength, not from the data length, so the two must be
         ' kept consistent. Trailing nulls in aucS0Data are dropped; no aucS0Data writes no text.
-        sLine = "S0" + Hex(stFirmware.stMotorola.ucS0RecordLength \ 2).PadLeft(2, "0") + "0000" + System.Text.Encoding.UTF8.GetString(If(stFirmware.stMotorola.aucS0Data, New Byte() {})).TrimEnd({ControlChars.NullChar})
+        sLine = "S0" + Hex(stFirmware.stMotorola.usS0RecordLength \ 2).PadLeft(2, "0") + "0000" + System.Text.Encoding.UTF8.GetString(If(stFirmware.stMotorola.aucS0Data, New Byte() {})).TrimEnd({ControlChars.NullChar})
         cWriter.WriteLine(sLine + MakeSRecordSum(sLine))
         sOrigin = ""
         sLine = ""
@@ -284,17 +284,17 @@ Public Class Class_S_Record
         ' not used. Two bytes are read per step, so the buffer length must be even.
         For iIndex = 0 To stFirmware.stData.aucPlainFirmware.Length - 1 Step 2
             If sLine.Length = 0 Then
-                sOrigin = Hex(stFirmware.ulTopAddr + iIndex).PadLeft(ucAddrType, "0")
+                sOrigin = Hex(stFirmware.ulTopAddr + iIndex).PadLeft(eAddrType, "0")
             End If
             ulDat = stFirmware.stData.aucPlainFirmware(iIndex) * 256 + stFirmware.stData.aucPlainFirmware(iIndex + 1)
             sLine += Hex(ulDat).PadLeft(4, "0")
             ulCounter += 2
-            ' A line is flushed once address, data and checksum characters reach ucRecordLength.
-            ' An S3 file read with 16 data bytes per line has count 0x15, so ucRecordLength is 42,
+            ' A line is flushed once address, data and checksum characters reach usRecordLength.
+            ' An S3 file read with 16 data bytes per line has count 0x15, so usRecordLength is 42,
             ' and 8 + 32 + 2 = 42 reproduces 16-byte lines.
-            If (ucAddrType + ulCounter * 2 + 2) >= stFirmware.stMotorola.ucRecordLength Then
+            If (eAddrType + ulCounter * 2 + 2) >= stFirmware.stMotorola.usRecordLength Then
                 ' The count byte is (address + data + checksum characters) / 2.
-                sLine = sAddrType + Hex((sLine.Length + 2 + ucAddrType) / 2).PadLeft(2, "0") + sOrigin + sLine
+                sLine = sAddrType + Hex((sLine.Length + 2 + eAddrType) / 2).PadLeft(2, "0") + sOrigin + sLine
                 sLine += MakeSRecordSum(sLine)
                 cWriter.WriteLine(sLine)
                 ulCounter = 0
@@ -307,7 +307,7 @@ Public Class Class_S_Record
         Next
         ' Flushes the last, shorter line.
         If sLine.Length > 0 Then
-            sLine = sAddrType + Hex((sLine.Length + 2 + ucAddrType) / 2).PadLeft(2, "0") + sOrigin + sLine
+            sLine = sAddrType + Hex((sLine.Length + 2 + eAddrType) / 2).PadLeft(2, "0") + sOrigin + sLine
             sLine += MakeSRecordSum(sLine)
             cWriter.WriteLine(sLine)          'S3 record
         End If

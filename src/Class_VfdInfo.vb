@@ -89,8 +89,8 @@ Public Class Class_VfdInfo
     <Serializable()>
     Public Structure MotorolaFormat_t
         Dim ucDataFormat As Byte 'S1/S2/S3
-        Dim ucRecordLength As UShort
-        Dim ucS0RecordLength As UShort
+        Dim usRecordLength As UShort
+        Dim usS0RecordLength As UShort
         Dim aucS0Data() As Byte
     End Structure
 
@@ -124,7 +124,7 @@ Public Class Class_VfdInfo
         Error_File_Not_Found = 4100
         Error_OS_Bit = 4101
 
-        Error_Read_Fiermware = 8192
+        Error_Read_Firmware = 8192
         Error_Decrypt_VfdInfo_FileVersion = 8448
         Error_Decrypt_VfdInfo_ID = 8704
         Error_Decrypt_VfdInfo_DataType = 8960
@@ -132,7 +132,7 @@ Public Class Class_VfdInfo
         Error_Decrypt_Firmware_DataType = 9472
         Error_Decrypt_Signature_ID = 9728
         Error_Decrypt_Signature_DataType = 9984
-        Error_Decrypt_Signature_Not_Mutch = 10240
+        Error_Decrypt_Signature_Not_Match = 10240
 
         Error_No_Ethernet_Adapter = 12288
         Error_VFD_Not_Found = 16384

@@ -22,20 +22,20 @@ Partial Public Class Form_Main
     ''' row against the loaded firmware file.
     ''' </summary>
     Private Sub UpdateDataGridView()
-        Dim lstRowIndex As Integer
-        Dim lstColIndex As Object
+        Dim iRow As Integer
+        Dim cCell As DataGridViewCell
         Dim i As Integer
 
         With DataGridView_VFD
-            For lstRowIndex = 1 To .RowCount
-                Dim ucVarsion As Byte
+            For iRow = 1 To .RowCount
+                Dim ucVersion As Byte
                 Dim j As Integer
                 Dim ulVfdVersion As UInteger
                 Dim ulFileVersion As UInteger
 
-                ucVarsion = 0
+                ucVersion = 0
                 ' Rows with no matching device keep their current values and colors.
-                If SearchDevice(.Rows(lstRowIndex - 1), _lstVfdInfo, i) Then
+                If SearchDevice(.Rows(iRow - 1), _lstVfdInfo, i) Then
                     With _tVfdFile
                         If .stVfdInfoData.astModelCode Is Nothing = False Then
                             ' Cleared first so a device that matches no model code stays
@@ -140,14 +140,14 @@ Partial Public Class Form_Main
                                                 ' the value 4. ucVersionCheck must stay within 1 to
                                                 ' 8, because a larger shift no longer fits CByte and
                                                 ' throws.
-                                                ucVarsion = CByte(ucVarsion Or (1 << (.ucVersionCheck - 1)))
+                                                ucVersion = CByte(ucVersion Or (1 << (.ucVersionCheck - 1)))
                                             End If
                                         End If
                                     End With
                                 Next
                                 ' OlderVersion is set only here, so it keeps its old value for
                                 ' devices that are not installable.
-                                If ucVarsion > 0 Then
+                                If ucVersion > 0 Then
                                     _lstVfdInfo(i).OlderVersion = True
                                 Else
                                     _lstVfdInfo(i).OlderVersion = False
@@ -160,12 +160,12 @@ Partial Public Class Form_Main
                                 _lstVfdInfo(i).InstallAvailable = False
                                 ' ColumnIndex_e follows the column order built in
                                 ' CreateDataGridViewItem.
-                                DataGridView_VFD.Rows(lstRowIndex - 1).Cells(ColumnIndex_e.IpAddress).Style.ForeColor = Color.FromArgb(255, 0, 0)
-                                DataGridView_VFD.Rows(lstRowIndex - 1).Cells(ColumnIndex_e.CheckBox).Value = False
+                                DataGridView_VFD.Rows(iRow - 1).Cells(ColumnIndex_e.IpAddress).Style.ForeColor = Color.FromArgb(255, 0, 0)
+                                DataGridView_VFD.Rows(iRow - 1).Cells(ColumnIndex_e.CheckBox).Value = False
                                 If _lstVfdInfo(i).VfdComm.VfdEthernet.IpAddrDuplicate Then
-                                    DataGridView_VFD.Rows(lstRowIndex - 1).Cells(ColumnIndex_e.UpdateStatus).Value = Library.GetIniValue(Class_Main.gastLanguageData.astUpdateStatusMessage, "UpdateStatus_Duplicate", "")
+                                    DataGridView_VFD.Rows(iRow - 1).Cells(ColumnIndex_e.UpdateStatus).Value = Library.GetIniValue(Class_Main.gastLanguageData.astUpdateStatusMessage, "UpdateStatus_Duplicate", "")
                                 Else
-                                    DataGridView_VFD.Rows(lstRowIndex - 1).Cells(ColumnIndex_e.UpdateStatus).Value = Library.GetIniValue(Class_Main.gastLanguageData.astUpdateStatusMessage, "UpdateStatus_OtherNW", "")
+                                    DataGridView_VFD.Rows(iRow - 1).Cells(ColumnIndex_e.UpdateStatus).Value = Library.GetIniValue(Class_Main.gastLanguageData.astUpdateStatusMessage, "UpdateStatus_OtherNW", "")
                                 End If
                             End If
 
@@ -176,7 +176,7 @@ Partial Public Class Form_Main
                                      Class_Communication.VfdMachineCode.ID_B2B,
                                      Class_Communication.VfdMachineCode.ID_F800
                                     _lstVfdInfo(i).InstallAvailable = False
-                                    DataGridView_VFD.Rows(lstRowIndex - 1).Cells(ColumnIndex_e.CheckBox).Value = False
+                                    DataGridView_VFD.Rows(iRow - 1).Cells(ColumnIndex_e.CheckBox).Value = False
                                 Case Else
                                     'nop
                             End Select
@@ -186,59 +186,59 @@ Partial Public Class Form_Main
                         ' Colors are applied in order and the last one wins: white, then blue on
                         ' success, yellow while updating a checked row, then red on failure.
                         If _lstVfdInfo(i).InstallAvailable Then
-                            For Each lstColIndex In DataGridView_VFD.Rows(lstRowIndex - 1).Cells
-                                CType(lstColIndex, DataGridViewCell).Style.BackColor = Color.FromArgb(255, 255, 255)
+                            For Each cCell In DataGridView_VFD.Rows(iRow - 1).Cells
+                                cCell.Style.BackColor = Color.FromArgb(255, 255, 255)
                             Next
 
                             If _lstVfdInfo(i).DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateSuccessful Then
-                                For Each lstColIndex In DataGridView_VFD.Rows(lstRowIndex - 1).Cells
-                                    CType(lstColIndex, DataGridViewCell).Style.BackColor = Color.FromArgb(64, 192, 255) 'rtcDodgerBlue
+                                For Each cCell In DataGridView_VFD.Rows(iRow - 1).Cells
+                                    cCell.Style.BackColor = Color.FromArgb(64, 192, 255) 'rtcDodgerBlue
                                 Next
                             End If
 
                             If _eInstallFlag = InstallStatus_e.Updating And _lstVfdInfo(i).CheckBox = True Then
-                                For Each lstColIndex In DataGridView_VFD.Rows(lstRowIndex - 1).Cells
-                                    CType(lstColIndex, DataGridViewCell).Style.BackColor = Color.FromArgb(255, 224, 16)
+                                For Each cCell In DataGridView_VFD.Rows(iRow - 1).Cells
+                                    cCell.Style.BackColor = Color.FromArgb(255, 224, 16)
                                 Next
                             End If
                             If _lstVfdInfo(i).DeviceStatus = Class_VfdInfo.DeviceStatus_e.UpdateFailed Then
                                 'INSTALL NG
-                                For Each lstColIndex In DataGridView_VFD.Rows(lstRowIndex - 1).Cells
-                                    CType(lstColIndex, DataGridViewCell).Style.BackColor = Color.FromArgb(255, 128, 128) 'rcLightRed
+                                For Each cCell In DataGridView_VFD.Rows(iRow - 1).Cells
+                                    cCell.Style.BackColor = Color.FromArgb(255, 128, 128) 'rcLightRed
                                 Next
                             End If
                         Else
-                            For Each lstColIndex In DataGridView_VFD.Rows(lstRowIndex - 1).Cells
-                                CType(lstColIndex, DataGridViewCell).Style.BackColor = Color.FromArgb(160, 160, 160)
+                            For Each cCell In DataGridView_VFD.Rows(iRow - 1).Cells
+                                cCell.Style.BackColor = Color.FromArgb(160, 160, 160)
                             Next
                         End If
                     End With
                 End If
-            Next lstRowIndex
+            Next iRow
         End With
         ' Repaints so the style changes show at once.
         DataGridView_VFD.Refresh()
     End Sub
 
-    Private Sub CreateCulumnCheckBox(ByVal sName As String, ByVal sHeaderText As String, ByVal iWidth As Integer, ByVal bReadOnly As Boolean)
-        Dim iCol As DataGridViewColumn = New DataGridViewCheckBoxColumn()
-        With iCol
+    Private Sub CreateColumnCheckBox(ByVal sName As String, ByVal sHeaderText As String, ByVal iWidth As Integer, ByVal bReadOnly As Boolean)
+        Dim cColumn As DataGridViewColumn = New DataGridViewCheckBoxColumn()
+        With cColumn
             .HeaderText = sHeaderText
             .DataPropertyName = sName
             .Width = iWidth
             .ReadOnly = bReadOnly
         End With
-        DataGridView_VFD.Columns.Add(iCol)
+        DataGridView_VFD.Columns.Add(cColumn)
     End Sub
 
-    Private Sub CreateCulumnText(ByVal sName As String, ByVal sHeaderText As String, ByVal iWidth As Integer, ByVal bReadOnly As Boolean)
+    Private Sub CreateColumnText(ByVal sName As String, ByVal sHeaderText As String, ByVal iWidth As Integer, ByVal bReadOnly As Boolean)
         With DataGridView_VFD
-            Dim iCol As New DataGridViewTextBoxColumn
-            iCol.HeaderText = sHeaderText
-            iCol.DataPropertyName = sName
-            iCol.Width = iWidth
-            iCol.ReadOnly = bReadOnly
-            .Columns.Add(iCol)
+            Dim cColumn As New DataGridViewTextBoxColumn
+            cColumn.HeaderText = sHeaderText
+            cColumn.DataPropertyName = sName
+            cColumn.Width = iWidth
+            cColumn.ReadOnly = bReadOnly
+            .Columns.Add(cColumn)
         End With
     End Sub
 
@@ -255,17 +255,17 @@ Partial Public Class Form_Main
             .Rows.Clear()
 
 
-            CreateCulumnCheckBox("CheckBox", "", 20, True)
-            CreateCulumnText("ModelName", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_VfdModel", ""), 200, True)
-            CreateCulumnText("SerialNumber", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Serial", ""), 100, True)
-            CreateCulumnText("UsbLocation", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_UsbLocation", ""), 120, True)
-            CreateCulumnText("IpAddress", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_IpAddress", ""), 100, True)
-            CreateCulumnText("Version", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Version", ""), 90, True)
-            CreateCulumnText("Version1", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Version", "") & "1", 80, True)
-            CreateCulumnText("Version2", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Version", "") & "2", 80, True)
-            CreateCulumnText("Version3", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Version", "") & "3", 80, True)
-            CreateCulumnText("Version4", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Version", "") & "4", 80, True)
-            CreateCulumnText("StatusMsg", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Status", ""), 340, True)
+            CreateColumnCheckBox("CheckBox", "", 20, True)
+            CreateColumnText("ModelName", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_VfdModel", ""), 200, True)
+            CreateColumnText("SerialNumber", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Serial", ""), 100, True)
+            CreateColumnText("UsbLocation", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_UsbLocation", ""), 120, True)
+            CreateColumnText("IpAddress", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_IpAddress", ""), 100, True)
+            CreateColumnText("Version", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Version", ""), 90, True)
+            CreateColumnText("Version1", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Version", "") & "1", 80, True)
+            CreateColumnText("Version2", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Version", "") & "2", 80, True)
+            CreateColumnText("Version3", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Version", "") & "3", 80, True)
+            CreateColumnText("Version4", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Version", "") & "4", 80, True)
+            CreateColumnText("StatusMsg", Library.GetIniValue(Class_Main.gastLanguageData.astListViewItemMessage, "ListViewItem_Status", ""), 340, True)
 
             .DataSource = _lstVfdInfo
             ' DoubleBuffered is a protected Control property, so it is set through reflection to
@@ -276,27 +276,27 @@ Partial Public Class Form_Main
 
     ''' <summary>
     ''' Matches the device serial against the serial cell first, then falls back to the IP or USB
-    ''' cell for the current mode. usIndex is written only on a match.
+    ''' cell for the current mode. iIndex is written only on a match.
     ''' </summary>
-    Private Function SearchDataGridView(ByVal cVfdComm As Class_Communication, ByRef cDataGridView As DataGridView, ByRef usIndex As Integer) As Boolean
+    Private Function SearchDataGridView(ByVal cVfdComm As Class_Communication, ByRef cDataGridView As DataGridView, ByRef iIndex As Integer) As Boolean
         With cDataGridView
             For i As Integer = 1 To .RowCount
                 If .Rows(i - 1).Cells(ColumnIndex_e.SerialNumber).Value.ToString = cVfdComm(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL) Then
-                    usIndex = (i - 1)
+                    iIndex = (i - 1)
                     Return True
                 End If
             Next
 
-            Return If(RBtn_Ethernet.Checked, SearchDataGridViewEther(cVfdComm.VfdEthernet.IpAddr, cDataGridView, usIndex), SearchDataGridViewUSB(cVfdComm.VfdUSB.Location, cDataGridView, usIndex))
+            Return If(RBtn_Ethernet.Checked, SearchDataGridViewEther(cVfdComm.VfdEthernet.IpAddr, cDataGridView, iIndex), SearchDataGridViewUSB(cVfdComm.VfdUSB.Location, cDataGridView, iIndex))
 
         End With
     End Function
 
-    Private Function SearchDataGridViewEther(ByVal sIpAddress As String, ByRef cDataGridView As DataGridView, ByRef usIndex As Integer) As Boolean
+    Private Function SearchDataGridViewEther(ByVal sIpAddress As String, ByRef cDataGridView As DataGridView, ByRef iIndex As Integer) As Boolean
         With cDataGridView
             For i As Integer = 1 To .RowCount
                 If .Rows(i - 1).Cells(ColumnIndex_e.IpAddress).Value.ToString = sIpAddress Then
-                    usIndex = (i - 1)
+                    iIndex = (i - 1)
                     Return True
                 End If
             Next
@@ -304,11 +304,11 @@ Partial Public Class Form_Main
         Return False
     End Function
 
-    Private Function SearchDataGridViewUSB(ByVal sUsbPort As String, ByRef cDataGridView As DataGridView, ByRef usIndex As Integer) As Boolean
+    Private Function SearchDataGridViewUSB(ByVal sUsbPort As String, ByRef cDataGridView As DataGridView, ByRef iIndex As Integer) As Boolean
         With cDataGridView
             For i As Integer = 1 To .RowCount
                 If .Rows(i - 1).Cells(ColumnIndex_e.UsbLocation).Value.ToString = sUsbPort Then
-                    usIndex = (i - 1)
+                    iIndex = (i - 1)
                     Return True
                 End If
             Next
@@ -320,12 +320,12 @@ Partial Public Class Form_Main
     ''' Only devices with a USB object are matched by serial, and an empty keyword always returns
     ''' False.
     ''' </summary>
-    Private Function SearchDevice(ByVal sKeyword As String, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef usIndex As Integer) As Boolean
+    Private Function SearchDevice(ByVal sKeyword As String, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef iIndex As Integer) As Boolean
         If sKeyword.Length > 0 Then
             For i As Integer = 1 To lstVfdInfo.Count
                 If lstVfdInfo(i - 1).VfdComm.VfdUSB IsNot Nothing Then
                     If lstVfdInfo(i - 1).VfdComm(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL) = sKeyword Then
-                        usIndex = (i - 1)
+                        iIndex = (i - 1)
                         Return True
                     End If
                 End If
@@ -338,43 +338,43 @@ Partial Public Class Form_Main
     ''' Same order as the grid-row overload: the serial in sub-item 2 first, then the IP address in
     ''' sub-item 4 or the USB location in sub-item 3.
     ''' </summary>
-    Private Function SearchDevice(ByVal cItem As System.Windows.Forms.ListViewItem, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef usIndex As Integer) As Boolean
+    Private Function SearchDevice(ByVal cItem As System.Windows.Forms.ListViewItem, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef iIndex As Integer) As Boolean
         If cItem.SubItems(2).Text.Length > 0 Then
             For i As Integer = 1 To lstVfdInfo.Count
                 If lstVfdInfo(i - 1).VfdComm(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL) = cItem.SubItems(2).Text Then
-                    usIndex = i - 1
+                    iIndex = i - 1
                     Return True
                 End If
             Next
         End If
 
-        Return If(RBtn_Ethernet.Checked, SearchDeviceEther(cItem.SubItems(4).Text, lstVfdInfo, usIndex), SearchDeviceUSB(cItem.SubItems(3).Text, lstVfdInfo, usIndex))
+        Return If(RBtn_Ethernet.Checked, SearchDeviceEther(cItem.SubItems(4).Text, lstVfdInfo, iIndex), SearchDeviceUSB(cItem.SubItems(3).Text, lstVfdInfo, iIndex))
     End Function
     ''' <summary>
     ''' The serial number cell is tried first. An empty serial or no match falls back to the IP
     ''' address in Ethernet mode, or the USB location otherwise.
     ''' </summary>
-    Private Function SearchDevice(ByVal cItem As System.Windows.Forms.DataGridViewRow, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef usIndex As Integer) As Boolean
+    Private Function SearchDevice(ByVal cItem As System.Windows.Forms.DataGridViewRow, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef iIndex As Integer) As Boolean
         If cItem.Cells(ColumnIndex_e.SerialNumber).Value.ToString.Length > 0 Then
             For i As Integer = 1 To lstVfdInfo.Count
                 If lstVfdInfo(i - 1).VfdComm(Class_Communication.CommandIndex_e.MODEL_COMM_SERIAL) = cItem.Cells(ColumnIndex_e.SerialNumber).Value.ToString Then
-                    usIndex = i - 1
+                    iIndex = i - 1
                     Return True
                 End If
             Next
         End If
 
-        Return If(_RBtn_Ethernet.Checked, SearchDeviceEther(cItem.Cells(ColumnIndex_e.IpAddress).Value.ToString, lstVfdInfo, usIndex), SearchDeviceUSB(cItem.Cells(ColumnIndex_e.UsbLocation).Value.ToString, lstVfdInfo, usIndex))
+        Return If(_RBtn_Ethernet.Checked, SearchDeviceEther(cItem.Cells(ColumnIndex_e.IpAddress).Value.ToString, lstVfdInfo, iIndex), SearchDeviceUSB(cItem.Cells(ColumnIndex_e.UsbLocation).Value.ToString, lstVfdInfo, iIndex))
     End Function
 
     ''' <summary>
     ''' The first match wins, and devices without a USB object are skipped.
     ''' </summary>
-    Private Function SearchDeviceUSB(ByVal sKeyword As String, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef usIndex As Integer) As Boolean
+    Private Function SearchDeviceUSB(ByVal sKeyword As String, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef iIndex As Integer) As Boolean
         For i As Integer = 1 To lstVfdInfo.Count
             If lstVfdInfo(i - 1).VfdComm.VfdUSB IsNot Nothing Then
                 If lstVfdInfo(i - 1).VfdComm.VfdUSB.Location = sKeyword Then
-                    usIndex = i - 1
+                    iIndex = i - 1
                     Return True
                 End If
             End If
@@ -385,11 +385,11 @@ Partial Public Class Form_Main
     ''' <summary>
     ''' The first match wins, and devices without an Ethernet object are skipped.
     ''' </summary>
-    Private Function SearchDeviceEther(ByVal sKeyword As String, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef usIndex As Integer) As Boolean
+    Private Function SearchDeviceEther(ByVal sKeyword As String, ByRef lstVfdInfo As SortableBindingList(Of Class_VfdInfo), ByRef iIndex As Integer) As Boolean
         For i As Integer = 1 To lstVfdInfo.Count
             If lstVfdInfo(i - 1).VfdComm.VfdEthernet IsNot Nothing Then
                 If lstVfdInfo(i - 1).VfdComm.VfdEthernet.IpAddr = sKeyword Then
-                    usIndex = i - 1
+                    iIndex = i - 1
                     Return True
                 End If
             End If
@@ -489,12 +489,12 @@ Partial Public Class Form_Main
                 Select Case eArea
                     Case Class_VfdInfo.DisplayArea_e.Area1
                         TBox_Version1.Text = Library.CreateRomNo(.stVersion, Class_Main.geInstallerMode)
-                        Dim comma_position As Integer = .stVersion.sLocalVersion.IndexOf(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
-                        If (comma_position >= 0) Then
+                        Dim iSeparatorPosition As Integer = .stVersion.sLocalVersion.IndexOf(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
+                        If (iSeparatorPosition >= 0) Then
                             ' Shows the integer part with two digits, so "3.12" gives "03".
                             ' TBox_Version is not cleared above, so a version without a separator
                             ' leaves the old text.
-                            TBox_Version.Text = Format(Val(.stVersion.sLocalVersion.Substring(0, comma_position)), "00")
+                            TBox_Version.Text = Format(Val(.stVersion.sLocalVersion.Substring(0, iSeparatorPosition)), "00")
                         End If
                     Case Class_VfdInfo.DisplayArea_e.Area2
                         TBox_Version2.Text = Library.CreateRomNo(.stVersion, Class_Main.geInstallerMode)
@@ -544,20 +544,20 @@ Partial Public Class Form_Main
                 ' On any failure a counter goes before the extension: "log.csv" becomes
                 ' "log_(1).csv", then "log_(2).csv" and so on, recursing until a file opens.
                 ' RightToLeft takes the last counter in the name.
-                Dim strMatche As Match = Regex.Match(sFileName, "_\(\d{1,}\)\.", RegexOptions.RightToLeft)
+                Dim strMatch As Match = Regex.Match(sFileName, "_\(\d{1,}\)\.", RegexOptions.RightToLeft)
                 Dim strNumber As String
 
-                If strMatche.Success = False Then
+                If strMatch.Success = False Then
                     sFileName = Path.GetDirectoryName(sFileName) & "\" & Path.GetFileNameWithoutExtension(sFileName) & "_(1)" & Path.GetExtension(sFileName)
                     Return CreateLogFile(sFileName)
                 Else
-                    strNumber = strMatche.Value
+                    strNumber = strMatch.Value
                     strNumber = strNumber.Replace("_(", "")
                     strNumber = strNumber.Replace(").", "")
                     ' Convert.ToByte limits the counter to 255. Past that it throws out of the
                     ' Catch block.
                     strNumber = "_(" & (Convert.ToByte(strNumber) + 1).ToString & ")."
-                    sFileName = sFileName.Replace(strMatche.Value, strNumber)
+                    sFileName = sFileName.Replace(strMatch.Value, strNumber)
                     Return CreateLogFile(sFileName)
                 End If
             End Try

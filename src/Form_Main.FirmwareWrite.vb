@@ -158,7 +158,7 @@ func_exit:
 
         Dim tVfdInfo As Class_VfdInfo
         Dim ulProgressMark As UInteger
-        Dim tProgressFreq As UInteger
+        Dim ulProgressCount As UInteger
         Dim tCmdStatus As Class_Communication.CmdStatus_t
         Dim iu As UShort
         Dim usLast As UShort
@@ -307,7 +307,7 @@ func_exit:
                 End With
             Next
 
-            tProgressFreq = 0
+            ulProgressCount = 0
 
             For iL As Integer = 0 To aucRomIdx.Length - 1
                 iu = aucRomIdx(iL)
@@ -364,10 +364,10 @@ func_exit:
                             End If
 
                             ist += length
-                            tProgressFreq += 1
+                            ulProgressCount += 1
                             ' 100L keeps the product in Long. For example, 37 of 120 blocks shows
                             ' 30.8%.
-                            InstallProgress(iIndex, sProgress & " " & ((100L * tProgressFreq) / ulProgressMark).ToString("F1") & "%")
+                            InstallProgress(iIndex, sProgress & " " & ((100L * ulProgressCount) / ulProgressMark).ToString("F1") & "%")
 
                         End With
                     Next
@@ -392,7 +392,7 @@ func_exit:
                 End With
             Next
 
-            tProgressFreq = 0
+            ulProgressCount = 0
 
             For iL As Integer = 0 To aucRomIdx.Length - 1
                 iu = aucRomIdx(iL)
@@ -436,8 +436,8 @@ func_exit:
                             End If
 
                             ist += ucData.Length
-                            tProgressFreq += 1
-                            InstallProgress(iIndex, sProgress & " " & ((100L * tProgressFreq) / ulProgressMark).ToString("F1") & "%")
+                            ulProgressCount += 1
+                            InstallProgress(iIndex, sProgress & " " & ((100L * ulProgressCount) / ulProgressMark).ToString("F1") & "%")
 
                         End With
                     Next ulAddrCount

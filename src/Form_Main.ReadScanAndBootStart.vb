@@ -327,7 +327,7 @@ Partial Public Class Form_Main
     '----------------------------------------------------------------------
     '無関係のコンポーネントを無効
     '----------------------------------------------------------------------
-    Private Sub ChangeControl(ByVal bEnable As Boolean, Optional ucContrl As ChangeControl_e = ChangeControl_e.CONTRL_ALL)
+    Private Sub ChangeControl(ByVal bEnable As Boolean, Optional eControl As ChangeControl_e = ChangeControl_e.CONTRL_ALL)
         MenuStrip1.Enabled = bEnable
 
         'ファームウェアボックス
@@ -372,7 +372,7 @@ Partial Public Class Form_Main
 
         ' CONTRL_SCAN leaves the read, selection and update buttons alone, so the caller must set
         ' them itself.
-        If ucContrl = ChangeControl_e.CONTRL_ALL Then
+        If eControl = ChangeControl_e.CONTRL_ALL Then
             Button_ReadVfdFile.Enabled = bEnable
             Button_SelectAllVFDs.Enabled = bEnable
             Button_SelectOldVFDs.Enabled = bEnable

@@ -333,14 +333,14 @@ Partial Public Class Form_Main
 
         End If
 
-        Dim ccRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
+        Dim cRegistry As New Class_Registry(Class_Registry.RegTopKeyType.CurrentUser)
         With _FormLang
             Dim drDlgRslt As DialogResult = .ShowDialog(Me)
             If drDlgRslt = DialogResult.OK Then
-                ccRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "LanguageFileName", .LanguageFileName)
+                cRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "LanguageFileName", .LanguageFileName)
                 ' The splash flag is cleared so the restart that follows does not show the splash
                 ' again.
-                ccRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "SplashScreen", Convert.ToUInt32(False))
+                cRegistry.SetRegistryData("Software\MELVIRIX\VFD Firmware Update Tool2", "SplashScreen", Convert.ToUInt32(False))
                 ' Settings are saved before Application.Restart so the new instance starts with
                 ' the current values.
                 SaveRegistrySettings()

@@ -295,7 +295,7 @@ Public Class Form_SearchNode
                 End Using
                 ' DialogResult is not set, so the dialog stays open for the operator to correct
                 ' the input.
-                GoTo SkyScan
+                GoTo SkipScan
             End If
 
             Dim IpAddr1 As String = TextBox_IpAddress11.Text & "." & TextBox_IpAddress12.Text & "." & TextBox_IpAddress13.Text & "." & TextBox_IpAddress14.Text
@@ -308,7 +308,7 @@ Public Class Form_SearchNode
                     MessageBox.Show(GetIniValue(_astLanguageData.astSearchNodeSettingDialog, "DialogMessage_02", ""),
                         GetIniValue(_astLanguageData.astSearchNodeSettingDialog, "DialogCaption_02", ""), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Using
-                GoTo SkyScan
+                GoTo SkipScan
             End If
         End If
 
@@ -331,7 +331,7 @@ Public Class Form_SearchNode
                     MessageBox.Show(GetIniValue(_astLanguageData.astSearchNodeSettingDialog, "DialogMessage_03", ""),
                         GetIniValue(_astLanguageData.astSearchNodeSettingDialog, "DialogCaption_03", ""), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Using
-                GoTo SkyScan
+                GoTo SkipScan
             End If
         End If
 
@@ -369,7 +369,7 @@ Public Class Form_SearchNode
         End If
         ProgressForm.Dispose()
         ProgressForm = Nothing
-SkyScan:
+SkipScan:
         Exit Sub
     End Sub
 #End Region

@@ -52,10 +52,10 @@ Public Class Form_VersionInfo
         Loop While pos >= 0
 
 
-        Dim parentFree As Size = TextRenderer.MeasureText(" ", font)
+        Dim lineSize As Size = TextRenderer.MeasureText(" ", font)
         ' The height of one line of the font times lineCount, plus Margin.Vertical (12); a height
         ' of 16 and 4 lines give 76.
-        TextBox_Copyright.Height = (parentFree.Height * lineCount) + TextBox_Copyright.Margin.Vertical
+        TextBox_Copyright.Height = (lineSize.Height * lineCount) + TextBox_Copyright.Margin.Vertical
 
     End Sub
 

@@ -117,9 +117,9 @@ Public Class DriveCommunicationTests
                 acComm(1).CheckVfdMode(VfdCommType_e.COMM_TYPE_USB)
 
                 Assert.Equal(VfdMode_e.MODE_VFD, acComm(0).VfdMode)
-                Assert.Equal(3, acComm(0).StaionNo)
+                Assert.Equal(3, acComm(0).StationNo)
                 Assert.Equal(ErrorCode_e.WD_USBD_STATUS_SUCCESS, acComm(0).GetVfdInfo())
-                acComm(0).StaionNo = 4
+                acComm(0).StationNo = 4
                 Assert.Equal(ErrorCode_e.VFD_NAK_ERR, acComm(0).GetVfdInfo())
 
                 Assert.Equal(VfdMode_e.MODE_BOOT, acComm(1).VfdMode)

@@ -70,8 +70,8 @@ Public Class FirmwareFileTests
         Assert.Equal(AppErrorCode_e.Error_Decrypt_VfdInfo_DataType, check(8, &HE4))
         Assert.Equal(AppErrorCode_e.Error_Decrypt_VfdInfo_FileVersion, check(8, &HF2))
         Assert.Equal(AppErrorCode_e.Error_Decrypt_Firmware_ID, check(iFirstBlock, AscW("X"c)))
-        Assert.Equal(AppErrorCode_e.Error_Decrypt_Signature_Not_Mutch, check(aucGood.Length - 60, aucGood(aucGood.Length - 60) Xor CByte(&HFF)))
-        Assert.Equal(AppErrorCode_e.Error_Read_Fiermware, New Class_Decrypt().DecryptVfdFile(aucGood.Take(200).ToArray(), stFile, False))
+        Assert.Equal(AppErrorCode_e.Error_Decrypt_Signature_Not_Match, check(aucGood.Length - 60, aucGood(aucGood.Length - 60) Xor CByte(&HFF)))
+        Assert.Equal(AppErrorCode_e.Error_Read_Firmware, New Class_Decrypt().DecryptVfdFile(aucGood.Take(200).ToArray(), stFile, False))
     End Sub
 
     <Fact>
