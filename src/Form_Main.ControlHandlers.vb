@@ -4,18 +4,6 @@ Option Compare Text
 Partial Public Class Form_Main
     Inherits Form
 
-#Region "Variables"
-
-#End Region
-
-#Region "Controls"
-
-#End Region
-
-#Region "User Attach/Detach USB Device"
-
-
-#End Region
 #Region "Ethernet&USB Change"
     ''==============================================================================
     ''' <summary>

@@ -11,12 +11,6 @@ Imports System.Text.RegularExpressions
 Partial Public Class Form_Main
     Inherits System.Windows.Forms.Form
 
-#Region "Property"
-#End Region
-
-#Region "Properties in designer"
-#End Region
-
     ''' <summary>
     ''' Recomputes install availability, the older-version flag and the row colors for every grid
     ''' row against the loaded firmware file.

@@ -204,7 +204,6 @@ Partial Public Class Form_Main
         DataGridView_VFD.CurrentCell = Nothing
     End Sub
 
-    '▲▲▲▲▲①③④<変数>▲▲▲▲▲
     '========================================================================================
     Public Enum ChangeControl_e As Integer
         CONTRL_ALL = 0
