@@ -1,6 +1,3 @@
-Imports System.Windows.Forms
-Imports VFD_Update_Tool2.Class_VfdInfo
-
 Public Class Class_VfdInfo
     Implements IDisposable
 

@@ -1,6 +1,5 @@
 Option Compare Text
 
-Imports System.ComponentModel
 Imports System.IO
 
 Public Class Form_Language

@@ -2,7 +2,6 @@ Option Compare Text
 
 
 Partial Public Class Form_Main
-    Inherits Form
 
 #Region "Ethernet&USB Change"
     ''==============================================================================

@@ -1,5 +1,4 @@
 Partial Class Form_Main
-    Inherits System.Windows.Forms.Form
 
     Friend WithEvents GroupBox_SelectFirmware As System.Windows.Forms.GroupBox
     Friend WithEvents Btn_SelectFirmware As System.Windows.Forms.Button

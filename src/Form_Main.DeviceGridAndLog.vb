@@ -9,7 +9,6 @@ Imports System.Net.NetworkInformation
 Imports System.Text.RegularExpressions
 
 Partial Public Class Form_Main
-    Inherits System.Windows.Forms.Form
 
     ''' <summary>
     ''' Recomputes install availability, the older-version flag and the row colors for every grid

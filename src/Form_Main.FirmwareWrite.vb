@@ -1,7 +1,4 @@
-Imports System.Collections.Concurrent
-
 Partial Public Class Form_Main
-    Inherits System.Windows.Forms.Form
 
     Public Function UpdateFirmware(ByVal iIndex As Integer, ByVal Result As Class_Communication.ErrorCode_e) As Class_Communication.ErrorCode_e
 

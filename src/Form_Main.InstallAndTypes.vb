@@ -1,7 +1,4 @@
-Imports System.Runtime.InteropServices
-
 Partial Public Class Form_Main
-    Inherits Form
 
     ''' <summary>
     ''' Runs the update on every drive in _lstVfdInfo as nine steps. Each step starts one task per

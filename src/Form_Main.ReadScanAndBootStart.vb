@@ -1,18 +1,14 @@
 Option Strict On
 
 Imports VFD_Update_Tool2.Class_Main
-Imports VFD_Update_Tool2.Class_Decrypt
 Imports VFD_Update_Tool2.Class_Communication
 Imports VFD_Update_Tool2.Class_VfdInfo
 
-Imports System.Xml                         'XMLファイル操作用
 Imports System.IO                                    'File確認用
 Imports System.Net.NetworkInformation          'ネットワーク情報用
 Imports System.Net.Sockets
-Imports System.Runtime.InteropServices.Marshal
 
 Partial Public Class Form_Main
-    Inherits Form
 
     '----------------------------------------------------------------------
     'プログレスバーのインクリメント

@@ -1,11 +1,9 @@
 Option Explicit On
 Option Strict On
-Imports System.ComponentModel
 Imports VFD_Update_Tool2.Class_Communication
 
 
 Partial Public Class Form_Main
-    Inherits System.Windows.Forms.Form
 
     'Windows フォーム デザイナーで必要です。
 

@@ -1,6 +1,5 @@
 Option Compare Text
 Option Explicit On
-Imports Microsoft.Win32
 Imports System.Runtime.InteropServices
 Imports System.IO
 Imports System.Text.RegularExpressions
