@@ -68,7 +68,7 @@ Public Class Form_EtherAdapter
     Private Sub Form_EtherAdapter_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         ' 選択されているAdapterのインデックスセット
         For i As Integer = 0 To _AdapterList.Count - 1
-            If (_EthernetAdapter.AdapterName = CType(_AdapterList.Item(i), Class_EthernetAdapter).AdapterName) Then
+            If (EthernetAdapter.AdapterName = CType(_AdapterList.Item(i), Class_EthernetAdapter).AdapterName) Then
                 ComboBox_EthernetAdapter.SelectedIndex = i
                 Exit For
             End If
@@ -91,7 +91,7 @@ Public Class Form_EtherAdapter
         For Each Adapter As Class_EthernetAdapter In _AdapterList
             Dim sIpAddr As String = Library.IpAddrString(Library.IpAddrValue(Adapter.IpAddr), True)
             If (ComboBox_EthernetAdapter.SelectedItem.ToString.CompareTo("[" & sIpAddr & "] " & Adapter.AdapterName & " (" & Adapter.AdapterDescription & ")") = 0) Then
-                With _EthernetAdapter
+                With EthernetAdapter
                     If (.IpAddr <> Adapter.IpAddr) Then
                         .SearchIpAddr1 = ""
                         .SearchIpAddr2 = ""

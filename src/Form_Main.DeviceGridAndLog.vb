@@ -61,7 +61,7 @@ Partial Public Class Form_Main
                                     ' A nonzero TgtAndFileInfo marks a write across the two model
                                     ' families in the comments above, which is allowed only over
                                     ' USB.
-                                    If _lstVfdInfo(i).VfdComm.TgtAndFileInfo <> 0 And _RBtn_Ethernet.Checked Then
+                                    If _lstVfdInfo(i).VfdComm.TgtAndFileInfo <> 0 And RBtn_Ethernet.Checked Then
                                         _lstVfdInfo(i).InstallAvailable = False
                                     End If
 
@@ -357,7 +357,7 @@ Partial Public Class Form_Main
             Next
         End If
 
-        Return If(_RBtn_Ethernet.Checked, SearchDeviceEther(cItem.Cells(ColumnIndex_e.IpAddress).Value.ToString, lstVfdInfo, iIndex), SearchDeviceUSB(cItem.Cells(ColumnIndex_e.UsbLocation).Value.ToString, lstVfdInfo, iIndex))
+        Return If(RBtn_Ethernet.Checked, SearchDeviceEther(cItem.Cells(ColumnIndex_e.IpAddress).Value.ToString, lstVfdInfo, iIndex), SearchDeviceUSB(cItem.Cells(ColumnIndex_e.UsbLocation).Value.ToString, lstVfdInfo, iIndex))
     End Function
 
     ''' <summary>
