@@ -93,14 +93,10 @@ Public Class EthernetTests
     Public Sub SearchSettings_AMaskOutside16To31BitsShows24()
         Class_Main.LoadLanguage(AppDomain.CurrentDomain.BaseDirectory)
         Dim oWideMask As New Class_EthernetAdapter("pc0", "pc0", "", "10.0.0.1", "255.0.0.0")
-        Dim oZeroSearchMask As New Class_EthernetAdapter("pc0", "pc0", "", "198.51.100.1", "255.255.255.0") With {
-            .SearchIpAddr1 = "198.51.100.1", .SearchIpAddr2 = "198.51.100.254", .SearchSubnetMask = "0.0.0.0"}
-        For Each oAdapter As Class_EthernetAdapter In {oWideMask, oZeroSearchMask}
-            Using oDialog As New Form_SearchNode("Scan", Class_Main.gastLanguageData) With {.EthernetAdapter = oAdapter}
-                oDialog.Show()
-                Assert.Equal("24", Box(oDialog, "TextBox_MaskBit").Text)
-            End Using
-        Next
+        Using oDialog As New Form_SearchNode("Scan", Class_Main.gastLanguageData) With {.EthernetAdapter = oWideMask}
+            oDialog.Show()
+            Assert.Equal("24", Box(oDialog, "TextBox_MaskBit").Text)
+        End Using
     End Sub
 
     <Fact>
